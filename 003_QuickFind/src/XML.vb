@@ -1,0 +1,146 @@
+Option Explicit On
+
+Imports IWshRuntimeLibrary
+Imports Microsoft.Win32
+Imports System.Resources
+Imports System.IO
+Imports System.Windows.Forms
+Imports System.Xml
+
+Module XML
+    Public XMLPath As String = GetPath(Environment.SpecialFolder.ApplicationData) & "\" & Application.ProductName
+    Public XML_File As String = XMLPath & "\Settings.xml"
+
+    ''' <summary>
+    ''' The file is created first if it is missing. Any load error other than 57 deletes the file
+    ''' and rebuilds it with the default views. False is still returned, so the caller's read falls
+    ''' back to its default and its save is dropped.
+    ''' </summary>
+    Public Function LoadSettingsXML(ByVal XMLDoc As XmlDocument) As Boolean
+        CreateNewXMLIfEmpty()
+        Try
+            XMLDoc.Load(XML_File)
+            Return True
+        Catch ex As Exception
+            Select Case Err.Number
+                Case 57 'file is already opened from this program instance
+                Case Else : CreateNewXMLIfEmpty(True)
+            End Select
+            Return False
+        End Try
+    End Function
+
+    Public Sub CreateNewXMLIfEmpty(Optional ByVal DeleteSettingsXML As Boolean = False)
+        If DeleteSettingsXML = True Then File.Delete(XML_File)
+        If FileExists(XML_File) = False Then
+            Directory.CreateDirectory(Path.GetDirectoryName(XML_File))
+            With New XmlTextWriter(XML_File, System.Text.Encoding.UTF8)
+                .WriteStartDocument(True)
+                .WriteComment("QuickFind configuration file: Do NOT modify!")
+                .WriteStartElement("QuickFind_Settings")
+                .WriteEndElement()
+                .WriteEndDocument()
+                .Close()
+            End With
+            ' The empty file must be written and closed before this call. Each SaveView write
+            ' reloads the file through LoadSettingsXML, which would otherwise come back here.
+            SetDefaultViews()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Keeps at most 14 entries, oldest first. An entry with the same file name without extension
+    ''' is removed first, so opening a link again moves it to the end. Links with equal names in
+    ''' different folders replace each other. With 14 entries and no match, the first one is dropped
+    ''' before appending.
+    ''' </summary>
+    Public Sub XML_SaveRecentFile(ByVal NewLink As String)
+        Dim xmlDoc1 As New XmlDocument
+        Dim xElemNode As XmlElement = xmlDoc1.CreateElement("File")
+        Dim Key As String = "Recently_Opened_Links"
+        If LoadSettingsXML(xmlDoc1) = False Then Exit Sub
+
+        Dim nodRecentEntryCount As XmlNode = xmlDoc1.DocumentElement.Item(Key)
+        If nodRecentEntryCount Is Nothing Then
+            nodRecentEntryCount = xmlDoc1.DocumentElement.AppendChild(xmlDoc1.CreateElement(Key))
+        End If
+
+        Dim iLastItemNumber As Integer = nodRecentEntryCount.ChildNodes.Count
+        If iLastItemNumber > 0 Then
+            Dim nodRecentEntries As XmlNode = xmlDoc1.DocumentElement.Item(Key)
+            For Each nodRecentEntries In nodRecentEntries.ChildNodes
+                Dim CurrentRecentEntry As String = CStr(nodRecentEntries.Attributes("Name").Value)
+                If CurrentRecentEntry = Path.GetFileNameWithoutExtension(NewLink) Then
+                    nodRecentEntryCount.RemoveChild(nodRecentEntries)
+                    iLastItemNumber -= 1
+                    Exit For
+                End If
+            Next
+        End If
+
+        If iLastItemNumber > 13 Then nodRecentEntryCount.RemoveChild(nodRecentEntryCount.FirstChild)
+        xElemNode.SetAttribute("Name", Path.GetFileNameWithoutExtension(NewLink))
+        xElemNode.SetAttribute("Value", NewLink)
+        nodRecentEntryCount.AppendChild(xElemNode)
+        xmlDoc1.Save(XML_File)
+    End Sub
+
+    ''' <summary>
+    ''' Removes the whole Key element, not only its children, and returns it detached. Returns
+    ''' Nothing when the file or the element is missing.
+    ''' </summary>
+    Public Function RemoveXML_ElementChildren(ByVal Key As String) As XmlNode
+        Dim xmlDoc1 As New XmlDocument
+        If FileExists(XML_File) Then
+            If LoadSettingsXML(xmlDoc1) = True Then
+                Dim nodRecentEntryCount As XmlNode = xmlDoc1.DocumentElement.Item(Key)
+                RemoveXML_ElementChildren = nodRecentEntryCount
+                If Not nodRecentEntryCount Is Nothing Then
+                    xmlDoc1.DocumentElement.RemoveChild(nodRecentEntryCount)
+                    xmlDoc1.Save(XML_File)
+                End If
+            End If
+        End If
+    End Function
+
+    ''' <summary>
+    ''' Settings are stored as &lt;QuickFind_Settings&gt;&lt;Key&gt;&lt;Element Name=".."
+    ''' Value=".."/&gt;&lt;/Key&gt;. Each call reloads the file, and a missing file, group or name
+    ''' returns DefaultValue.
+    ''' </summary>
+    Public Function GetXMLVal(ByVal Key As String, ByVal Name As String, ByVal DefaultValue As String) As String
+        Dim xmlDoc3 As New XmlDocument
+        Dim nodReadKey As XmlNode
+        If LoadSettingsXML(xmlDoc3) = False Then Return DefaultValue
+        nodReadKey = xmlDoc3.SelectSingleNode("QuickFind_Settings/" & Key & "/Element[@Name='" & Name & "']")
+        If nodReadKey Is Nothing Then Return DefaultValue
+        Return nodReadKey.Attributes("Value").Value
+    End Function
+
+    ''' <summary>
+    ''' Creates the group and the Element as needed, and saves the whole file on every call.
+    ''' </summary>
+    Public Sub SaveXMLVal(ByVal Key As String, ByVal Name As String, ByVal Value As String)
+        Dim xmlDoc2 As New XmlDocument
+        Dim nodReadKey As XmlNode
+        Dim nodMatchKey As XmlNode
+        Dim xElemNode As XmlElement
+        If LoadSettingsXML(xmlDoc2) = False Then Exit Sub
+        nodMatchKey = xmlDoc2.SelectSingleNode("QuickFind_Settings/" & Key)
+        If nodMatchKey Is Nothing Then xmlDoc2.DocumentElement.AppendChild(xmlDoc2.CreateElement(Key))
+
+        nodReadKey = xmlDoc2.SelectSingleNode("QuickFind_Settings/" & Key & "/Element[@Name='" & Name & "']")
+        If nodReadKey Is Nothing Then
+            xElemNode = xmlDoc2.CreateElement("Element")
+            xElemNode.SetAttribute("Name", Name)
+            xElemNode.SetAttribute("Value", Value)
+            nodReadKey = xmlDoc2.DocumentElement.Item(Key)
+            nodReadKey.AppendChild(xElemNode)
+        Else
+            nodReadKey.Attributes("Name").Value = Name
+            nodReadKey.Attributes("Value").Value = Value
+        End If
+        xmlDoc2.Save(XML_File)
+    End Sub
+
+End Module
