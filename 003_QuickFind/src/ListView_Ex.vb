@@ -305,7 +305,6 @@ Public Class MenuItemEx
 
         sfText.Dispose()
         shortcutFormat.Dispose()
-        g.Dispose()
 
     End Sub 'DrawItem
 
@@ -454,7 +453,6 @@ Public Class MenuItemEx2
         foreground.Dispose()
         newFont.Dispose()
         sfText.Dispose()
-        g.Dispose()
 
     End Sub
 

@@ -118,9 +118,10 @@ Public Module ModLinks
             Dim EnumFolders = CType(CType(FolderArr(x), Integer), Module1.Search_In)
 
             With frmMain.DefInstance
+                Try
 
                 ' Each folder is scanned first; only after that is its watcher pointed at the
-                ' folder and enabled.
+                ' folder and enabled. A folder that does not exist gets no watcher.
                 If EnumFolders = Search_In.Desktop Then
                     FPath = Module1.GetPath(System.Environment.SpecialFolder.DesktopDirectory)
                     ModLinks.GetAllLinks(FPath, EnumFolders)
@@ -181,6 +182,8 @@ Public Module ModLinks
                     .FSW_QuickFind_Favorites.EnableRaisingEvents = True
                 End If
 
+                Catch ex As ArgumentException
+                End Try
             End With
 
         Next
@@ -391,9 +394,9 @@ Public Module ModLinks
     Public Sub SaveCurrentView()
 
         Dim CurNumb As Integer = CType(XML.GetXMLVal("Settings", "LastIndex", CType(2, String)), Integer)
-        qLib.XML.SaveXMLVal("CustomView" & CType(CurNumb, String), _
+        XML.SaveXMLVal("CustomView" & CType(CurNumb, String), _
         "Reverse", CType(CurrentView.Reverse, String))
-        qLib.XML.SaveXMLVal("CustomView" & CType(CurNumb, String), _
+        XML.SaveXMLVal("CustomView" & CType(CurNumb, String), _
         "SortBy", CType(CurrentView.SortBy, String))
 
     End Sub

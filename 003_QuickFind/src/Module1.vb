@@ -233,7 +233,8 @@ Public Module Module1
     ''' For Desktop and Startmenu, the result is the parent of the common application-data folder
     ''' plus the leaf name of the current user's folder. For example, "C:\Documents and Settings\All
     ''' Users\Application Data" gives "C:\Documents and Settings\All Users\Desktop". QuickLaunch and
-    ''' QuickFind_Favorites come from the current user's roaming folder instead.
+    ''' QuickFind_Favorites come from the current user's roaming folder instead. Without a start
+    ''' menu folder of its own (as under Mono) Startmenu gives Nothing, not the all-users root.
     ''' </summary>
     Public Function GetAllUsersPath(ByVal Path As AllUsersPath) As String
         Dim RootPath As String = GetPath(Environment.SpecialFolder.CommonApplicationData)
@@ -243,7 +244,7 @@ Public Module Module1
             Case AllUsersPath.Desktop
                 Pth = RootPath & "\" & System.IO.Path.GetFileName(GetPath(Environment.SpecialFolder.DesktopDirectory))
             Case AllUsersPath.Startmenu
-                Pth = RootPath & "\" & System.IO.Path.GetFileName(GetPath(Environment.SpecialFolder.StartMenu))
+                If GetPath(Environment.SpecialFolder.StartMenu) <> "" Then Pth = RootPath & "\" & System.IO.Path.GetFileName(GetPath(Environment.SpecialFolder.StartMenu))
             Case AllUsersPath.QuickLaunch
                 Pth = GetPath(Environment.SpecialFolder.ApplicationData) & "\Microsoft\Internet Explorer\Quick Launch"
             Case AllUsersPath.QuickFind_Favorites
@@ -406,6 +407,17 @@ Public Module Module1
         Catch
             Dim ErrMsg = GetLngStringByName("Msg_Browser")
             MsgBox(ErrMsg, MsgBoxStyle.Information)
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Opens the link through the shell, so that its target runs. A failure is shown here.
+    ''' </summary>
+    Public Sub ExecuteLink(ByVal Path As String)
+        Try
+            Process.Start(Path)
+        Catch ex As Exception
+            ShowErrMsg(ex)
         End Try
     End Sub
 

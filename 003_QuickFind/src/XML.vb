@@ -86,6 +86,21 @@ Module XML
     End Sub
 
     ''' <summary>
+    ''' Lists the links that XML_SaveRecentFile keeps in the tray menu CM1, before its last entry
+    ''' (Exit). Separator 4 shows only when there is a recent link.
+    ''' </summary>
+    Public Sub XML_LoadRecentFiles()
+        Dim xmlDoc1 As New XmlDocument
+        If LoadSettingsXML(xmlDoc1) = False Then Exit Sub
+        Dim nodRecentEntries As XmlNode = xmlDoc1.DocumentElement.Item("Recently_Opened_Links")
+        CM1.MenuItems(4).Visible = nodRecentEntries IsNot Nothing AndAlso nodRecentEntries.HasChildNodes
+        If nodRecentEntries Is Nothing Then Exit Sub
+        For Each nodEntry As XmlNode In nodRecentEntries.ChildNodes
+            CM1.MenuItems.Add(CM1.MenuItems.Count - 1, New MenuItemEx(nodEntry.Attributes("Name").Value, AddressOf frmMain.DefInstance.RecentMenuEvents, Nothing, nodEntry.Attributes("Value").Value))
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Removes the whole Key element, not only its children, and returns it detached. Returns
     ''' Nothing when the file or the element is missing.
     ''' </summary>

@@ -1963,7 +1963,7 @@ Partial Public Class frmMain
                 e.Handled = True
             Case ChrW(17)
                 e.Handled = True
-            Case ControlChars.Esc
+            Case ChrW(27)
                 e.Handled = True
         End Select
     End Sub
