@@ -49,8 +49,8 @@ Public Class ListViewItemEx
     Private LocVal As Module1.Search_In
 
     ''' <summary>
-    ''' Tag holds the link's full path; GetAllLinks passes it lower-cased so it matches the
-    ''' DupList entries.
+    ''' Tag holds the link's full path as GetAllLinks found it, so it matches the DupList
+    ''' entries.
     ''' </summary>
     Sub New(ByVal Text As String, Optional ByVal Tag As String = "", Optional ByVal ColorIndex As Integer = 0, Optional ByVal Extension As String = ".lnk")
         MyBase.New(Text)

@@ -12,7 +12,7 @@ Imports System.Configuration.ConfigurationSettings
 
 ''' <summary>
 ''' Shared scan state. ListViewItems is the list being shown, AllItems gathers every item found,
-''' DupList holds lower-case paths to skip on an update and ListViewItemsCACHE is restored on
+''' DupList holds the paths to skip on an update and ListViewItemsCACHE is restored on
 ''' abort.
 ''' </summary>
 Public Module ModLinks
@@ -228,9 +228,9 @@ Public Module ModLinks
                 Dim Extension As String = IO.Path.GetExtension(FileF).ToLower
                 If Extension = ".lnk" Or Extension = ".url" Then
 
-                    ' Lower-cased so it matches DupList and is stored that way as the item
-                    ' Tag.
-                    Dim fPath As String = FileF.ToLower
+                    ' Kept as found on disk: it matches DupList and is stored that way as the
+                    ' item Tag, and it still opens on a case-sensitive file system.
+                    Dim fPath As String = FileF
                     Dim i As Integer = DupList.IndexOf(fPath)
                     If i = -1 Then
 

@@ -1220,7 +1220,7 @@ Partial Public Class frmMain
             Dim Item As ListViewItemEx
             Item = CType(ModLinks.ListViewItems.Item(i), ListViewItemEx)
             Dim ChkPath As String
-            ChkPath = CStr(Item.Tag.ToLower)
+            ChkPath = CStr(Item.Tag)
             Dim CheckPath As String
             Dim TargetPath As String
             Dim NotExists As Boolean
@@ -1608,8 +1608,8 @@ Partial Public Class frmMain
         EnColor_hlp = CBool(GetXMLVal("Settings", "EnableHighlightColor" & 4, CStr(Resize)))
         EnColor_pdf = CBool(GetXMLVal("Settings", "EnableHighlightColor" & 5, CStr(Resize)))
 
-        'Change SearchIn
-        LinkLabel1.Text = "> " & CFG.Desc
+        'Change SearchIn (on the window's own thread: Mono's LinkLabel breaks when its text changes while it paints)
+        Invoke(New MethodInvoker(Sub() LinkLabel1.Text = "> " & CFG.Desc))
         LinkLabel1.Refresh()
 
         AllowColors = CBool(GetXMLVal("Settings", "AllowColors", CStr(True)))
@@ -2420,7 +2420,7 @@ Partial Public Class frmMain
     End Sub
     ''' <summary>
     ''' Rewrites the Tag of every item under the old folder. The new folder name is read from disk
-    ''' with Dir so its casing matches. Tags are stored in lower case and sort keys 0 and 1 are
+    ''' with Dir so its casing matches. Tags keep the casing on disk and sort keys 0 and 1 are
     ''' rebuilt the same way Loadcache builds them.
     ''' </summary>
     Public Sub FSW_UpdateRenamedDirectory(ByVal OldDirPath As String, ByVal NewDirPath As String)
@@ -2441,8 +2441,8 @@ Partial Public Class frmMain
                     NewDirPath = Directory.GetParent(NewDirPath).FullName & "\" & Dir(NewDirPath, FileAttribute.Directory)
                     ' Only the first match is replaced, ignoring case. For example
                     ' "c:\a\tools\x.lnk" with old "C:\A\Tools" and new "C:\A\Tools2" becomes
-                    ' "c:\a\tools2\x.lnk".
-                    Dim NewTag As String : NewTag = Replace(ChkPath, OldDirPath, NewDirPath, 1, 1, CompareMethod.Text).ToLower
+                    ' "C:\A\Tools2\x.lnk".
+                    Dim NewTag As String : NewTag = Replace(ChkPath, OldDirPath, NewDirPath, 1, 1, CompareMethod.Text)
                     Item.Tag = NewTag
                     'Set new Namesort ARRAY
                     Item.Sort_ARRAY(0) = Item.Text & "_" & NewTag
@@ -2458,7 +2458,7 @@ Partial Public Class frmMain
     End Sub
     ''' <summary>
     ''' The new display name comes from Dir on the new path, so it matches the casing on disk. The
-    ''' Tag is stored in lower case, as in FSW_UpdateRenamedDirectory.
+    ''' Tag keeps the casing of the new path, as in FSW_UpdateRenamedDirectory.
     ''' </summary>
     Public Sub FSW_EditRenamedFile(ByVal OldFilePath As String, ByVal NewFilePath As String)
         Dim LVc As Integer
@@ -2479,7 +2479,7 @@ Partial Public Class frmMain
                     With CType(ModLinks.ListViewItems(i), ListViewItemEx)
                         'Set new name
                         .Text = NewName
-                        Dim NewTag As String : NewTag = NewFilePath.ToLower
+                        Dim NewTag As String : NewTag = NewFilePath
                         'Set new pathname
                         .Tag = NewTag
                         'Set new Namesort ARRAY

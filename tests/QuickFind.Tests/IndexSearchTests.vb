@@ -1,0 +1,121 @@
+Imports System.IO
+Imports QuickFind
+
+''' <summary>
+''' Jobs 2 and 3: the index of the current view, its cache, and the search box.
+''' </summary>
+Public Class IndexSearchTests
+
+    <Fact>
+    Public Sub IndexListsTheViewsLinksSortedWithIconAndColourByTargetType()
+        Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe", "Manual.lnk=pdf", "Page.lnk=htm", "Help.lnk=chm", "Folder.lnk=dir", "Example.url=http://www.example.com/")
+        OnUI(Sub()
+                 Assert.Equal("Example, Folder, Help, Manual, Notes, Page, Tool", ItemNames(F))
+                 Assert.Equal("2 0 4 5 3 2 1", String.Join(" ", F.LV.Items.Cast(Of ListViewItem).Select(Function(I) I.ImageIndex)))
+                 Assert.Equal(GetItemColor(_ItemColor.EXE), F.LV.Items(6).BackColor)
+                 Assert.Equal("7 items", F.stsLabel.Text)
+             End Sub)
+        Assert.True(File.Exists(GetCacheFile()))
+    End Sub
+
+    <Fact>
+    Public Sub CacheIsWrittenAndReadBackOnTheNextStart()
+        Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe")
+        Dim Records As New List(Of StructureItem)
+        Dim Rec As StructureItem
+        FileOpen(1, GetCacheFile(), OpenMode.Random)
+        Do Until EOF(1)
+            FileGet(1, Rec)
+            Records.Add(Rec)
+        Loop
+        ' The first record gets another colour; a file unchanged since then keeps its record's colour.
+        Rec = Records(0)
+        Rec.ColorIndex = 5
+        FilePut(1, Rec, 1)
+        FileClose(1)
+        Assert.Equal(Desktop & "/Notes.lnk 3 " & Desktop & "/Tool.lnk 1", String.Join(" ", Records.OrderBy(Function(R) R.Tag).Select(Function(R) R.Tag & " " & R.ColorIndex)))
+
+        OnUI(Sub()
+                 FirstUpdate = True
+                 F.ThreadLoadcache()
+             End Sub)
+        WaitLoaded(F)
+        OnUI(Sub() Assert.Equal(5, F.LV.Items.Cast(Of ListViewItem).Single(Function(I) CStr(I.Tag) = Rec.Tag).ImageIndex))
+    End Sub
+
+    <Fact>
+    Public Sub UpdateF5AddsNewLinksAndDropsDeletedOnes()
+        Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe")
+        File.Delete(Path.Combine(Desktop, "Tool.lnk"))
+        MakeLink(Path.Combine(Desktop, "Manual.lnk=pdf"))
+        OnUI(Sub() CType(F.Menu.MenuItems(1).MenuItems(6), MenuItem).PerformClick())
+        WaitLoaded(F)
+        OnUI(Sub() Assert.Equal("Manual, Notes", ItemNames(F)))
+    End Sub
+
+    <Fact>
+    Public Sub TypingFiltersByNameIgnoringCase()
+        Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe", "Manual.lnk=pdf")
+        OnUI(Sub()
+                 F.Tb1.Text = "O"
+                 Assert.Equal("Notes, Tool", ItemNames(F))
+                 F.Tb1.Text = "nOT"
+                 Assert.Equal("Notes", ItemNames(F))
+                 Assert.Equal("1 items", F.stsLabel.Text)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SmartSortPutsTheSingleWordFirstAndUninstallersLast()
+        Dim F As frmMain = Fresh("Uninstall Tool.lnk=exe", "Tool deinstallieren.lnk=exe", "Tool Pro.lnk=exe", "Tool.lnk=exe")
+        OnUI(Sub()
+                 F.Tb1.Text = "tool"
+                 ' Only the single word and the uninstaller are placed: the rest follows the string order.
+                 Assert.Matches("^Tool, .*, Uninstall Tool$", ItemNames(F))
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ArrowAndPageKeysMoveTheSelectionWithinTheList()
+        Dim F As frmMain = Fresh("A.lnk=txt", "B.lnk=txt", "C.lnk=txt")
+        Dim Selected = Function() F.LV.SelectedItems(0).Text
+        OnUI(Sub()
+                 F.LV.SelectedItems.Clear()
+                 Raise(F.Tb1, "OnKeyDown", New KeyEventArgs(Keys.Down))
+                 Assert.Equal("A", Selected())
+                 Raise(F.Tb1, "OnKeyDown", New KeyEventArgs(Keys.PageDown))
+                 Assert.Equal("C", Selected())
+                 Raise(F.Tb1, "OnKeyDown", New KeyEventArgs(Keys.Up))
+                 Assert.Equal("B", Selected())
+                 Raise(F.Tb1, "OnKeyDown", New KeyEventArgs(Keys.Home))
+                 Assert.Equal("A", Selected())
+                 Raise(F.Tb1, "OnKeyDown", New KeyEventArgs(Keys.End))
+                 Assert.Equal("C", Selected())
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub F3AndTheResetButtonStartANewSearch()
+        Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe")
+        OnUI(Sub()
+                 F.Tb1.Text = "not"
+                 Press(F, Keys.F3)
+                 Assert.Equal("", F.Tb1.Text)
+                 Assert.Equal(2, F.LV.Items.Count)
+                 F.Tb1.Text = "not"
+                 F.ButtonReset.PerformClick()
+                 Assert.Equal(2, F.LV.Items.Count)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EnterOnAWebAddressOpensIt()
+        Dim F As frmMain = Fresh()
+        ' Mono never hands a URL on to a browser, so the program's own message about it shows.
+        Assert.Equal({"No web browser could be started."}, Dialogs(Sub()
+                                                                        F.Tb1.Text = "www.example.com"
+                                                                        Press(F, Keys.Enter)
+                                                                    End Sub, "OK"))
+    End Sub
+
+End Class

@@ -1,0 +1,83 @@
+Imports System.IO
+Imports System.Threading
+
+''' <summary>
+''' Jobs 1 and 16: QuickFind.exe started as its user starts it, in a process of its own (it ends
+''' with End), driven through its window with xdotool.
+''' </summary>
+Public Class StartExitTests
+
+    Private ReadOnly Home As String = Path.Combine(Root, "start-" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly Config As String = Path.Combine(Home, "config", "QuickFind")
+
+    Private Function Start(Optional ByVal Args As String = "") As Process
+        Directory.CreateDirectory(Path.Combine(Home, "Desktop"))
+        Dim Info As New ProcessStartInfo("mono", """" & GetType(QuickFind.frmMain).Assembly.Location & """ " & Args)
+        Info.UseShellExecute = False
+        Info.EnvironmentVariables("XDG_CONFIG_HOME") = Path.Combine(Home, "config")
+        Info.EnvironmentVariables("XDG_DESKTOP_DIR") = Path.Combine(Home, "Desktop")
+        Info.EnvironmentVariables("TMPDIR") = Home
+        Return Process.Start(Info)
+    End Function
+
+    Private Function Xdotool(ByVal Args As String) As String
+        Dim Info As New ProcessStartInfo("xdotool", Args) With {.UseShellExecute = False, .RedirectStandardOutput = True}
+        Using P As Process = Process.Start(Info)
+            Dim Output As String = P.StandardOutput.ReadToEnd()
+            P.WaitForExit()
+            Return Output.Trim()
+        End Using
+    End Function
+
+    Private Sub WaitFor(ByVal Done As Func(Of Boolean))
+        For i As Integer = 1 To 300
+            If Done() Then Exit Sub
+            Thread.Sleep(100)
+        Next
+        Assert.True(Done())
+    End Sub
+
+    <Fact>
+    Public Sub StartIndexesTheDesktopAndFileExitSavesBoundsAndCache()
+        Directory.CreateDirectory(Path.Combine(Home, "Desktop"))
+        MakeLink(Path.Combine(Home, "Desktop", "Notes.lnk=txt"))
+        Using App As Process = Start()
+            WaitFor(Function() File.Exists(Path.Combine(Config, "Cache.qch")))
+            Dim Settings As String = File.ReadAllText(Path.Combine(Config, "Settings.xml"))
+            For View As Integer = 0 To 4
+                Assert.Contains("<CustomView" & View & ">", Settings)
+            Next
+            ' File > Exit, clicked where the menu bar and the File menu show it.
+            Dim Window As String = ""
+            WaitFor(Function()
+                        Window = Xdotool("search --onlyvisible --name ^QuickFind$")
+                        Return Window <> ""
+                    End Function)
+            Dim Geometry() As String = Xdotool("getwindowgeometry --shell " & Window).Split({vbLf}, StringSplitOptions.None)
+            Dim X As Integer = CInt(Geometry(1).Substring(2)), Y As Integer = CInt(Geometry(2).Substring(2))
+            Xdotool("mousemove " & (X + 15) & " " & (Y + 10) & " click 1")
+            Thread.Sleep(1000)
+            Xdotool("mousemove " & (X + 38) & " " & (Y + 74) & " click 1")
+            Assert.True(App.WaitForExit(20000))
+        End Using
+        Dim Saved As String = File.ReadAllText(Path.Combine(Config, "Settings.xml"))
+        Assert.Contains("Name=""frmMainLeft""", Saved)
+        Assert.Contains("Name=""frmMainHeight""", Saved)
+        Assert.True(File.Exists(Path.Combine(Config, "Cache.qch")))
+    End Sub
+
+    <Fact>
+    Public Sub ASecondStartJustEnds()
+        Using App As Process = Start("/s")
+            WaitFor(Function() File.Exists(Path.Combine(Config, "Cache.qch")))
+            ' Without a window manager (none runs here) /s leaves the window unmapped, in the tray only.
+            Assert.Equal("", Xdotool("search --onlyvisible --name ^QuickFind$"))
+            Using Second As Process = Start()
+                Assert.True(Second.WaitForExit(20000))
+            End Using
+            Assert.False(App.HasExited)
+            App.Kill()
+        End Using
+    End Sub
+
+End Class
