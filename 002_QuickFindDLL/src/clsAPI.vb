@@ -1,3 +1,5 @@
+Imports System.Runtime.InteropServices
+
 ''' <summary>
 ''' Windows shell calls: the properties sheet of a file and the icon Windows shows for a file.
 ''' </summary>
@@ -12,7 +14,9 @@ Public Class clsAPI
 
     Private Const SHOP_FILEPATH As Integer = 2
 
-    Private Declare Unicode Function SHObjectProperties Lib "shell32" (ByVal hwnd As IntPtr, ByVal shopObjectType As Integer, ByVal pszObjectName As String, ByVal pszPropertyPage As String) As Boolean
+    <DllImport("shell32", CharSet:=CharSet.Unicode)>
+    Private Shared Function SHObjectProperties(ByVal hwnd As IntPtr, ByVal shopObjectType As Integer, ByVal pszObjectName As String, ByVal pszPropertyPage As String) As Boolean
+    End Function
 
     ''' <summary>
     ''' Opens the shell's properties sheet of the file or folder at Path.

@@ -754,8 +754,8 @@ Partial Public Class frmMain
                 SelectedItemText = SelectedItem.Text
                 ext = Path.GetExtension(SelectedItemPath).ToLower
                 ' The destination name is the display text plus the source extension, for example
-                ' "Editor" + ".lnk".
-                FilePath_A = TargetPath & "\" & SelectedItemText & ext
+                ' "Editor" + ".lnk", joined with the system's separator so the same-file check holds.
+                FilePath_A = Path.Combine(TargetPath, SelectedItemText & ext)
 
                 'Wenn Quelldatei und zieldatei gleich ist (z.B Make shortcut here)
                 If FilePath_A.ToLower = SelectedItemPath.ToLower Then
@@ -1608,9 +1608,11 @@ Partial Public Class frmMain
         EnColor_hlp = CBool(GetXMLVal("Settings", "EnableHighlightColor" & 4, CStr(Resize)))
         EnColor_pdf = CBool(GetXMLVal("Settings", "EnableHighlightColor" & 5, CStr(Resize)))
 
-        'Change SearchIn (on the window's own thread: Mono's LinkLabel breaks when its text changes while it paints)
-        Invoke(New MethodInvoker(Sub() LinkLabel1.Text = "> " & CFG.Desc))
-        LinkLabel1.Refresh()
+        'Change SearchIn (on the window's own thread: Mono's LinkLabel breaks when another thread paints it)
+        Invoke(New MethodInvoker(Sub()
+                                     LinkLabel1.Text = "> " & CFG.Desc
+                                     LinkLabel1.Refresh()
+                                 End Sub))
 
         AllowColors = CBool(GetXMLVal("Settings", "AllowColors", CStr(True)))
 

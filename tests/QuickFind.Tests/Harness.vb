@@ -40,6 +40,9 @@ Public Module Harness
         ' The UI thread must not touch this module before its constructor has ended.
         Dim Ready As New ManualResetEvent(False), Ctl As Control = Nothing
         Dim T As New Thread(Sub()
+                                ' Mono's LinkLabel now and then fails to paint while another thread lays the
+                                ' window out; that is reported here instead of in Mono's exception dialog.
+                                AddHandler Application.ThreadException, Sub(Sender, E) Console.Error.WriteLine("Windows Forms: " & E.Exception.Message)
                                 Ctl = New Control()
                                 Dim Handle As IntPtr = Ctl.Handle
                                 Ready.Set()
@@ -158,10 +161,17 @@ Public Module Harness
 
     ''' <summary>
     ''' Runs Work on the UI thread and answers every dialog it opens, in turn, with Replies: a
-    ''' button's caption presses it; "=text" puts the text into the dialog's first text box and
-    ''' accepts. Returns each dialog's message (a message box) or title.
+    ''' button's caption presses it; "=text" puts the text into the dialog's text box (a file
+    ''' dialog's file name) and accepts. Returns each dialog's message (a message box) or title.
     ''' </summary>
     Public Function Dialogs(ByVal Work As Action, ParamArray Replies() As String) As List(Of String)
+        Return Dialogs(Work, Sub(Dlg, Count) Reply(Dlg, Replies(Math.Min(Count, Replies.Length) - 1)))
+    End Function
+
+    ''' <summary>
+    ''' Runs Work on the UI thread and hands every dialog it opens to Handle with its number (from 1).
+    ''' </summary>
+    Public Function Dialogs(ByVal Work As Action, ByVal Handle As Action(Of Form, Integer)) As List(Of String)
         Dim Seen As New List(Of String)
         OnUI(Sub()
                  Dim Known As New List(Of Form)(Application.OpenForms.Cast(Of Form))
@@ -172,7 +182,7 @@ Public Module Harness
                                                Known.Add(Dlg)
                                                Dim Msg As FieldInfo = Dlg.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                                                Seen.Add(If(Msg Is Nothing, Dlg.Text, CStr(Msg?.GetValue(Dlg))))
-                                               Reply(Dlg, Replies(Math.Min(Seen.Count, Replies.Length) - 1))
+                                               Handle(Dlg, Seen.Count)
                                            Next
                                        End Sub
                  Tick.Start()
@@ -185,12 +195,55 @@ Public Module Harness
         Return Seen
     End Function
 
+    Public Sub Reply(ByVal Dlg As Form, ByVal Answer As String)
+        If Answer.StartsWith("=") Then
+            ' An input box has a text box; Mono's file dialog takes the file name in its editable combo box.
+            Dim Box As Control = Controls(Dlg).OfType(Of TextBox).FirstOrDefault()
+            If Box Is Nothing Then Box = Controls(Dlg).OfType(Of ComboBox).First(Function(C) C.DropDownStyle = ComboBoxStyle.DropDown)
+            Box.Text = Answer.Substring(1)
+            CType(Dlg.AcceptButton, Button).PerformClick()
+        Else
+            Controls(Dlg).OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = Answer).PerformClick()
+        End If
+    End Sub
+
+    Public Function Controls(ByVal Parent As Control) As IEnumerable(Of Control)
+        Return Parent.Controls.Cast(Of Control).SelectMany(Function(C) {C}.Concat(Controls(C)))
+    End Function
+
+    Public Function Control(Of T As Control)(ByVal Parent As Control, ByVal Name As String) As T
+        Return Controls(Parent).OfType(Of T).First(Function(C) C.Name = Name)
+    End Function
+
+    ''' <summary>
+    ''' Clicks a check box as the user does: it changes, then raises Click.
+    ''' </summary>
+    Public Sub Toggle(ByVal Box As CheckBox)
+        Box.Checked = Not Box.Checked
+        Raise(Box, "OnClick", EventArgs.Empty)
+    End Sub
+
+    Public Function Setting(ByVal Name As String) As String
+        Return QuickFind.XML.GetXMLVal("Settings", Name, "")
+    End Function
+
+    ''' <summary>
+    ''' Waits, pumping the UI thread's messages, until Done holds or 15 seconds have passed.
+    ''' </summary>
+    Public Function Eventually(ByVal Done As Func(Of Boolean)) As Boolean
+        For i As Integer = 1 To 150
+            If OnUI(Function() Done()) Then Return True
+            Thread.Sleep(100)
+        Next
+        Return False
+    End Function
+
     ''' <summary>
     ''' Runs Work on a desktop with a window manager (openbox), as the program's user has one: only
     ''' a window manager minimises a window under X.
     ''' </summary>
     Public Sub WithWindowManager(ByVal Work As Action)
-        Using WM As Process = Process.Start(New ProcessStartInfo("openbox") With {.UseShellExecute = False, .RedirectStandardError = True})
+        Using WM As Process = Process.Start(New ProcessStartInfo("sh", "-c 'exec openbox >/dev/null 2>&1'") With {.UseShellExecute = False})
             Thread.Sleep(1500)
             Try
                 Work()
@@ -226,19 +279,6 @@ Public Module Harness
              End Sub)
         OnUI(Sub() Pick(Shown))
     End Sub
-
-    Private Sub Reply(ByVal Dlg As Form, ByVal Answer As String)
-        If Answer.StartsWith("=") Then
-            Controls(Dlg).OfType(Of TextBox).First().Text = Answer.Substring(1)
-            CType(Dlg.AcceptButton, Button).PerformClick()
-        Else
-            Controls(Dlg).OfType(Of Button).First(Function(B) B.Text.Replace("&", "") = Answer).PerformClick()
-        End If
-    End Sub
-
-    Public Function Controls(ByVal Parent As Control) As IEnumerable(Of Control)
-        Return Parent.Controls.Cast(Of Control).SelectMany(Function(C) {C}.Concat(Controls(C)))
-    End Function
 
     ''' <summary>
     ''' Raises an event the way Windows Forms does, through the control's protected On... method.
