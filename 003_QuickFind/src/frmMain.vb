@@ -2437,8 +2437,9 @@ Partial Public Class frmMain
             Try
                 Item = CType(ModLinks.ListViewItems.Item(i), ListViewItemEx)
                 ChkPath = CStr(Item.Tag)
-                ' Like treats [, ], # and ? in folder names as pattern characters.
-                If LCase(ChkPath) Like LCase(OldDirPath) & "\*" Then
+                ' Like treats [, ], # and ? in folder names as pattern characters. The separator is
+                ' the system's own, as in the watcher's paths.
+                If LCase(ChkPath) Like LCase(OldDirPath) & Path.DirectorySeparatorChar & "*" Then
                     DirC += 1
                     NewDirPath = Directory.GetParent(NewDirPath).FullName & "\" & Dir(NewDirPath, FileAttribute.Directory)
                     ' Only the first match is replaced, ignoring case. For example

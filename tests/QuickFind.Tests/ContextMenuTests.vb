@@ -6,6 +6,7 @@ Imports QuickFind
 ''' from stubs/, which log the folder or file they were asked to show.
 ''' </summary>
 Public Class ContextMenuTests
+    Inherits ProgramTest
 
     ''' <summary>
     ''' Opens the list's context menu for the selection, as a right click does, and clicks an entry.
@@ -28,7 +29,8 @@ Public Class ContextMenuTests
                  Press(F, Keys.F8)
                  Press(F, Keys.F7)
              End Sub)
-        Assert.Equal({Desktop, Targets}, LogLines(ExplorerLog, 2))
+        ' Each Explorer runs on its own, so their lines come in any order.
+        Assert.Equal(Desktop & "|" & Targets, String.Join("|", LogLines(ExplorerLog, 2).OrderBy(Function(L) L, StringComparer.Ordinal)))
         OnUI(Sub()
                  SelectItems(F, "Sub")
                  Press(F, Keys.F7)

@@ -36,7 +36,8 @@ Public Module Harness
         Environment.SetEnvironmentVariable("EXPLORER_LOG", ExplorerLog)
         Environment.SetEnvironmentVariable("SHELL32_LOG", Shell32Log)
         Environment.SetEnvironmentVariable("USER32_KEYS", KeysFile)
-        mono_runtime_set_main_args(1, New String() {GetType(QuickFind.frmMain).Assembly.Location})
+        ' The test folder, not xunit's shadow copy: ReadMe.txt, de\ and LNKShellEx.exe lie beside it.
+        mono_runtime_set_main_args(1, New String() {Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "QuickFind.exe")})
         ' The UI thread must not touch this module before its constructor has ended.
         Dim Ready As New ManualResetEvent(False), Ctl As Control = Nothing
         Dim T As New Thread(Sub()
@@ -216,10 +217,9 @@ Public Module Harness
     End Function
 
     ''' <summary>
-    ''' Clicks a check box as the user does: it changes, then raises Click.
+    ''' Clicks a check box as the user does: OnClick changes it, then raises Click.
     ''' </summary>
     Public Sub Toggle(ByVal Box As CheckBox)
-        Box.Checked = Not Box.Checked
         Raise(Box, "OnClick", EventArgs.Empty)
     End Sub
 
@@ -327,3 +327,13 @@ Public Module Harness
     End Function
 
 End Module
+
+''' <summary>
+''' Every test class inherits this, so the harness is ready before a test method is compiled (Mono
+''' runs the program's module initialisers then, and they read the folders and the exe path).
+''' </summary>
+Public MustInherit Class ProgramTest
+    Protected Sub New()
+        Directory.CreateDirectory(Harness.Root)
+    End Sub
+End Class

@@ -5,6 +5,7 @@ Imports QuickFind
 ''' Jobs 2 and 3: the index of the current view, its cache, and the search box.
 ''' </summary>
 Public Class IndexSearchTests
+    Inherits ProgramTest
 
     <Fact>
     Public Sub IndexListsTheViewsLinksSortedWithIconAndColourByTargetType()

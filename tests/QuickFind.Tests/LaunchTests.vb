@@ -6,6 +6,7 @@ Imports QuickFind
 ''' Job 4: launching links, and the recent list every launch goes into.
 ''' </summary>
 Public Class LaunchTests
+    Inherits ProgramTest
 
     Private Function Recent() As String
         Dim Doc As New XmlDocument

@@ -6,6 +6,7 @@ Imports QuickFind
 ''' Jobs 6 and 8: the Send To submenu and the QuickFind favorites menu.
 ''' </summary>
 Public Class SendToFavoritesTests
+    Inherits ProgramTest
 
     Private Sub SendTo(ByVal F As frmMain, ByVal Entry As Module1.SendTo)
         Raise(CM2, "OnPopup", EventArgs.Empty)

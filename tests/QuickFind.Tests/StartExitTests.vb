@@ -6,13 +6,14 @@ Imports System.Threading
 ''' with End), driven through its window with xdotool.
 ''' </summary>
 Public Class StartExitTests
+    Inherits ProgramTest
 
     Private ReadOnly Home As String = Path.Combine(Root, "start-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Config As String = Path.Combine(Home, "config", "QuickFind")
 
     Private Function Start(Optional ByVal Args As String = "") As Process
         Directory.CreateDirectory(Path.Combine(Home, "Desktop"))
-        Dim Info As New ProcessStartInfo("mono", """" & GetType(QuickFind.frmMain).Assembly.Location & """ " & Args)
+        Dim Info As New ProcessStartInfo("mono", """" & Application.ExecutablePath & """ " & Args)
         Info.UseShellExecute = False
         Info.EnvironmentVariables("XDG_CONFIG_HOME") = Path.Combine(Home, "config")
         Info.EnvironmentVariables("XDG_DESKTOP_DIR") = Path.Combine(Home, "Desktop")

@@ -6,6 +6,7 @@ Imports QuickFind
 ''' Job 7: views, sorting, selecting and the dead-link search.
 ''' </summary>
 Public Class ViewsTests
+    Inherits ProgramTest
 
     Private Function ViewMenu(ByVal F As frmMain, ParamArray Path() As Integer) As MenuItem
         Dim Item As Menu = F.Menu.MenuItems(1)
