@@ -103,11 +103,8 @@ Public Module Harness
     ''' </summary>
     Public Function Fresh(ParamArray Links() As String) As QuickFind.frmMain
         Dim F As QuickFind.frmMain = Main()
-        WaitWatchers(F)
+        StopWatchers(F)
         OnUI(Sub()
-                 For Each W As QuickFind.FileSystemWatcherEx In {F.FSW_Desktop, F.FSW_Desktop_A, F.FSW_Startmenu, F.FSW_Startmenu_A, F.FSW_QuickLaunch, F.FSW_Favorites, F.FSW_Recent, F.FSW_QuickFind_Favorites}
-                     W.EnableRaisingEvents = False
-                 Next
                  F.Tb1.Text = ""
                  File.Delete(QuickFind.XML.XML_File)
                  File.Delete(QuickFind.GetCacheFile())
@@ -124,6 +121,18 @@ Public Module Harness
         WaitLoaded(F)
         Return F
     End Function
+
+    ''' <summary>
+    ''' Lets a running live update end and switches the watchers off, as a new index does.
+    ''' </summary>
+    Public Sub StopWatchers(ByVal F As QuickFind.frmMain)
+        WaitWatchers(F)
+        OnUI(Sub()
+                 For Each W As QuickFind.FileSystemWatcherEx In {F.FSW_Desktop, F.FSW_Desktop_A, F.FSW_Startmenu, F.FSW_Startmenu_A, F.FSW_QuickLaunch, F.FSW_Favorites, F.FSW_Recent, F.FSW_QuickFind_Favorites}
+                     W.EnableRaisingEvents = False
+                 Next
+             End Sub)
+    End Sub
 
     ''' <summary>
     ''' Waits until the live update, which the watchers start, has ended (it refuses a new index).

@@ -47,6 +47,8 @@ Public Class IndexSearchTests
     <Fact>
     Public Sub UpdateF5AddsNewLinksAndDropsDeletedOnes()
         Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe")
+        ' Unwatched, as the live update would make these changes itself.
+        StopWatchers(F)
         File.Delete(Path.Combine(Desktop, "Tool.lnk"))
         MakeLink(Path.Combine(Desktop, "Manual.lnk=pdf"))
         OnUI(Sub() CType(F.Menu.MenuItems(1).MenuItems(6), MenuItem).PerformClick())

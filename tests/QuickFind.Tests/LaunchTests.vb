@@ -45,7 +45,7 @@ Public Class LaunchTests
     <Fact>
     Public Sub ALinkWhoseFileIsGoneIsOfferedForRemoval()
         Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe")
-        OnUI(Sub() F.FSW_Desktop.EnableRaisingEvents = False)
+        StopWatchers(F)
         File.Delete(Path.Combine(Desktop, "Notes.lnk"))
         Dim Shown As List(Of String) = Dialogs(Sub()
                                                    SelectItems(F, "Notes")
