@@ -26,7 +26,7 @@ Public Class clsAPI
     End Sub
 
     Public Shared Function GetDefaultIcon(ByVal Path As String, ByVal Size As IconSize) As Icon
-        Return New Icon(Icon.ExtractAssociatedIcon(Path), Size, Size)
+        Return Icon.FromHandle(New Bitmap(Icon.ExtractAssociatedIcon(Path).ToBitmap(), Size, Size).GetHicon())
     End Function
 
 End Class

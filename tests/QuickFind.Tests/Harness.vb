@@ -253,7 +253,15 @@ Public Module Harness
     ''' </summary>
     Public Sub WithWindowManager(ByVal Work As Action)
         Using WM As Process = Process.Start(New ProcessStartInfo("sh", "-c 'exec openbox >/dev/null 2>&1'") With {.UseShellExecute = False})
-            Thread.Sleep(1500)
+            ' xdotool reads the number of desktops only from a running window manager.
+            For i As Integer = 1 To 100
+                Using Probe As Process = Process.Start(New ProcessStartInfo("xdotool", "get_num_desktops") With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+                    Probe.WaitForExit()
+                    If Probe.ExitCode = 0 Then Exit For
+                End Using
+                Thread.Sleep(100)
+            Next
+            Thread.Sleep(300)
             Try
                 Work()
             Finally

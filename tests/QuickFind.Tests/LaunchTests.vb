@@ -25,7 +25,7 @@ Public Class LaunchTests
                                                                      End Sub, "OK")
                               Assert.Equal(1, Shown.Count)
                               Assert.Equal("Notes", Recent())
-                              Assert.Equal(FormWindowState.Minimized, OnUI(Function() F.WindowState))
+                              Assert.True(Eventually(Function() F.WindowState = FormWindowState.Minimized))
                           End Sub)
     End Sub
 

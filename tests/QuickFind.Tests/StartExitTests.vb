@@ -11,6 +11,14 @@ Public Class StartExitTests
     Private ReadOnly Home As String = Path.Combine(Root, "start-" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Config As String = Path.Combine(Home, "config", "QuickFind")
 
+    ''' <summary>
+    ''' The visible windows titled QuickFind that were not there before: the tests' own main window
+    ''' shares the display.
+    ''' </summary>
+    Private Function NewWindows(ByVal Before As String) As String
+        Return String.Join(vbLf, Xdotool("search --onlyvisible --name ^QuickFind$").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).Except(Before.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)))
+    End Function
+
     Private Function Start(Optional ByVal Args As String = "") As Process
         Directory.CreateDirectory(Path.Combine(Home, "Desktop"))
         Dim Info As New ProcessStartInfo("mono", """" & Application.ExecutablePath & """ " & Args)
@@ -42,6 +50,7 @@ Public Class StartExitTests
     Public Sub StartIndexesTheDesktopAndFileExitSavesBoundsAndCache()
         Directory.CreateDirectory(Path.Combine(Home, "Desktop"))
         MakeLink(Path.Combine(Home, "Desktop", "Notes.lnk=txt"))
+        Dim Before As String = Xdotool("search --onlyvisible --name ^QuickFind$")
         Using App As Process = Start()
             WaitFor(Function() File.Exists(Path.Combine(Config, "Cache.qch")))
             Dim Settings As String = File.ReadAllText(Path.Combine(Config, "Settings.xml"))
@@ -51,7 +60,7 @@ Public Class StartExitTests
             ' File > Exit, clicked where the menu bar and the File menu show it.
             Dim Window As String = ""
             WaitFor(Function()
-                        Window = Xdotool("search --onlyvisible --name ^QuickFind$")
+                        Window = NewWindows(Before)
                         Return Window <> ""
                     End Function)
             Dim Geometry() As String = Xdotool("getwindowgeometry --shell " & Window).Split({vbLf}, StringSplitOptions.None)
@@ -69,10 +78,11 @@ Public Class StartExitTests
 
     <Fact>
     Public Sub ASecondStartJustEnds()
+        Dim Before As String = Xdotool("search --onlyvisible --name ^QuickFind$")
         Using App As Process = Start("/s")
             WaitFor(Function() File.Exists(Path.Combine(Config, "Cache.qch")))
             ' Without a window manager (none runs here) /s leaves the window unmapped, in the tray only.
-            Assert.Equal("", Xdotool("search --onlyvisible --name ^QuickFind$"))
+            Assert.Equal("", NewWindows(Before))
             Using Second As Process = Start()
                 Assert.True(Second.WaitForExit(20000))
             End Using
