@@ -118,6 +118,22 @@ Public Class OptionsLanguageTests
     End Sub
 
     <Fact>
+    Public Sub SettingsKeepTheirValuesFallBackToDefaultsAndABrokenFileIsRebuilt()
+        Fresh()
+        Assert.Equal("default", XML.GetXMLVal("Settings", "Missing", "default"))
+        SaveXMLVal("Settings", "Opacity", "0.7")
+        SaveXMLVal("Settings", "Opacity", "0.8")
+        Assert.Equal("0.8", Setting("Opacity"))
+        Assert.Equal(1, File.ReadAllText(XML.XML_File).Split({"Name=""Opacity"""}, StringSplitOptions.None).Length - 1)
+        ' A file that is not XML is replaced by a new one with the default views, and the value
+        ' asked for falls back to its default.
+        File.WriteAllText(XML.XML_File, "not xml")
+        Assert.Equal("default", XML.GetXMLVal("Settings", "Opacity", "default"))
+        Assert.Equal("Desktop & Start menu", XML.GetXMLVal("CustomView2", "Description", ""))
+        Assert.Equal("", Setting("Opacity"))
+    End Sub
+
+    <Fact>
     Public Sub LanguageMenuSwitchesEveryCaptionAndBothLanguagesHoldTheSameKeys()
         Dim F As frmMain = Fresh()
         Dim Keys = Function() As String()
