@@ -339,6 +339,9 @@ Public Module Harness
             If Lines.Length >= Expected Then Exit For
             Thread.Sleep(50)
         Next
+        ' A line still on its way belongs to this read, not to the next.
+        Thread.Sleep(300)
+        If File.Exists(Log) Then Lines = File.ReadAllLines(Log)
         File.Delete(Log)
         Return Lines
     End Function
