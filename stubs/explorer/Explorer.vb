@@ -14,7 +14,18 @@ Module Explorer
         Dim Log As String = Environment.GetEnvironmentVariable("EXPLORER_LOG")
         If String.IsNullOrEmpty(Log) Then Log = Path.Combine(Path.GetTempPath(), "explorer.log")
         Console.WriteLine("explorer: " & Folder)
+        ' Several Explorers may log at once: a lock file that only one can create keeps each line whole.
+        Dim Lock As FileStream = Nothing
+        Do While Lock Is Nothing
+            Try
+                Lock = New FileStream(Log & ".lock", FileMode.CreateNew)
+            Catch ex As IOException
+                Threading.Thread.Sleep(10)
+            End Try
+        Loop
         File.AppendAllText(Log, Folder & vbLf)
+        Lock.Close()
+        File.Delete(Log & ".lock")
         Return 0
     End Function
 

@@ -119,6 +119,7 @@ Public Module Harness
                  F.ThreadLoadcache()
              End Sub)
         WaitLoaded(F)
+        WaitWatchers(F)
         Return F
     End Function
 

@@ -39,6 +39,7 @@ Public Class TrayHelpHotkeyTests
                               Assert.True(Eventually(Function() F.Visible AndAlso F.WindowState = FormWindowState.Normal))
                               OnUI(Sub() Press(F, Keys.Escape))
                               Assert.True(Eventually(Function() Not F.Visible))
+                              Threading.Thread.Sleep(500)
                               OnUI(Sub()
                                        Raise(CM1, "OnPopup", EventArgs.Empty)
                                        CM1.MenuItems(0).PerformClick()
