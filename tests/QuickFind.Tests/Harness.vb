@@ -139,9 +139,11 @@ Public Module Harness
     ''' Waits until the live update, which the watchers start, has ended (it refuses a new index).
     ''' </summary>
     Public Sub WaitWatchers(ByVal F As QuickFind.frmMain)
+        ' An update waits a second for more changes, so the watchers count as quiet after 1.2 s idle.
         Dim Running As FieldInfo = F.GetType().GetField("TR_Running", BindingFlags.NonPublic Or BindingFlags.Instance)
-        Thread.Sleep(300)
-        Do While CBool(Running.GetValue(F))
+        Dim Quiet As Integer = 0
+        Do While Quiet < 12
+            Quiet = If(CBool(Running.GetValue(F)), 0, Quiet + 1)
             Thread.Sleep(100)
         Loop
         OnUI(Sub() Application.DoEvents())

@@ -53,10 +53,8 @@ Public Class StartExitTests
         Dim Before As String = Xdotool("search --onlyvisible --name ^QuickFind$")
         Using App As Process = Start()
             WaitFor(Function() File.Exists(Path.Combine(Config, "Cache.qch")))
-            Dim Settings As String = File.ReadAllText(Path.Combine(Config, "Settings.xml"))
-            For View As Integer = 0 To 4
-                Assert.Contains("<CustomView" & View & ">", Settings)
-            Next
+            ' The program may be writing Settings.xml while it is read.
+            WaitFor(Function() Enumerable.Range(0, 5).All(Function(View) File.ReadAllText(Path.Combine(Config, "Settings.xml")).Contains("<CustomView" & View & ">")))
             ' File > Exit, clicked where the menu bar and the File menu show it.
             Dim Window As String = ""
             WaitFor(Function()
