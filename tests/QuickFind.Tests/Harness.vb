@@ -186,18 +186,27 @@ Public Module Harness
     ''' </summary>
     Public Function Dialogs(ByVal Work As Action, ByVal Handle As Action(Of Form, Integer)) As List(Of String)
         Dim Seen As New List(Of String)
+        Dim Known As List(Of Form) = OnUI(Function() New List(Of Form)(Application.OpenForms.Cast(Of Form)))
+        WhileTicking(Work, Sub()
+                               For Each Dlg As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                   If Known.Contains(Dlg) OrElse Not Dlg.Visible Then Continue For
+                                   Known.Add(Dlg)
+                                   Dim Msg As FieldInfo = Dlg.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                                   Seen.Add(If(Msg Is Nothing, Dlg.Text, CStr(Msg?.GetValue(Dlg))))
+                                   Handle(Dlg, Seen.Count)
+                               Next
+                           End Sub)
+        Return Seen
+    End Function
+
+    ''' <summary>
+    ''' Runs Work on the UI thread while OnTick runs every 50 ms, also inside the message loops of
+    ''' the dialogs and menus Work opens.
+    ''' </summary>
+    Private Sub WhileTicking(ByVal Work As Action, ByVal OnTick As Action)
         OnUI(Sub()
-                 Dim Known As New List(Of Form)(Application.OpenForms.Cast(Of Form))
                  Dim Tick As New System.Windows.Forms.Timer With {.Interval = 50}
-                 AddHandler Tick.Tick, Sub()
-                                           For Each Dlg As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                               If Known.Contains(Dlg) OrElse Not Dlg.Visible Then Continue For
-                                               Known.Add(Dlg)
-                                               Dim Msg As FieldInfo = Dlg.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
-                                               Seen.Add(If(Msg Is Nothing, Dlg.Text, CStr(Msg?.GetValue(Dlg))))
-                                               Handle(Dlg, Seen.Count)
-                                           Next
-                                       End Sub
+                 AddHandler Tick.Tick, Sub() OnTick()
                  Tick.Start()
                  Try
                      Work()
@@ -205,8 +214,7 @@ Public Module Harness
                      Tick.Dispose()
                  End Try
              End Sub)
-        Return Seen
-    End Function
+    End Sub
 
     Public Sub Reply(ByVal Dlg As Form, ByVal Answer As String)
         If Answer.StartsWith("=") Then
@@ -281,22 +289,12 @@ Public Module Harness
     ''' </summary>
     Public Sub Popup(ByVal Owner As Control, ByVal Work As Action, ByVal Pick As Action(Of Menu))
         Dim Shown As Menu = Nothing
-        OnUI(Sub()
-                 Dim Tick As New System.Windows.Forms.Timer With {.Interval = 50}
-                 AddHandler Tick.Tick, Sub()
-                                           Dim Tracker As Object = GetType(Control).GetProperty("ActiveTracker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Owner.FindForm())
-                                           If Tracker Is Nothing Then Exit Sub
-                                           Tick.Stop()
-                                           Shown = CType(Tracker.GetType().GetField("TopMenu", BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).GetValue(Tracker), Menu)
-                                           Tracker.GetType().GetMethod("Deactivate", BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).Invoke(Tracker, Nothing)
-                                       End Sub
-                 Tick.Start()
-                 Try
-                     Work()
-                 Finally
-                     Tick.Dispose()
-                 End Try
-             End Sub)
+        WhileTicking(Work, Sub()
+                               Dim Tracker As Object = GetType(Control).GetProperty("ActiveTracker", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(Owner.FindForm())
+                               If Tracker Is Nothing OrElse Shown IsNot Nothing Then Exit Sub
+                               Shown = CType(Tracker.GetType().GetField("TopMenu", BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).GetValue(Tracker), Menu)
+                               Tracker.GetType().GetMethod("Deactivate", BindingFlags.NonPublic Or BindingFlags.Instance Or BindingFlags.Public).Invoke(Tracker, Nothing)
+                           End Sub)
         OnUI(Sub() Pick(Shown))
     End Sub
 
