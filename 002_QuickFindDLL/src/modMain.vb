@@ -31,7 +31,8 @@ Public Module modMain
             End If
 
             'Programm Path Suche über Registry
-            If zFolder Like "*:\*\{*}" Then
+            ' Compared with "\" separators, as the pattern has them, whichever the system uses.
+            If zFolder.Replace(Path.DirectorySeparatorChar, "\"c) Like "*:\*\{*}" Then
                 Dim DisplayName As String
                 Dim ProgrammNames() As String
                 ' The last path segment, a braced name, is used as the uninstall subkey name.

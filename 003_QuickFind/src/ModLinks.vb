@@ -310,14 +310,17 @@ Public Module ModLinks
 
             If .Timer.Enabled Then .t.Abort()
 
-            ErrMod.SetStatus(ErrMod.Status.statusLoadingCache)
             ' After this, ListViewItems and ListViewItemsCACHE are the same list object, so
             ' adding to or clearing one changes both.
             ListViewItems = ListViewItemsCACHE
-            .FindLinks(.Tb1.Text, True)
+            ' The list and labels change on the window's own thread, not on this loader thread.
+            .Invoke(New MethodInvoker(Sub()
+                                          ErrMod.SetStatus(ErrMod.Status.statusLoadingCache)
+                                          .FindLinks(.Tb1.Text, True)
 
-            ErrMod.SetItemsCount(-1)
-            .Lbl_HideLV.SendToBack()
+                                          ErrMod.SetItemsCount(-1)
+                                          .Lbl_HideLV.SendToBack()
+                                      End Sub))
 
             .t.Abort()
         End With

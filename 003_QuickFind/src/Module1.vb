@@ -104,10 +104,10 @@ Public Module Module1
     Public Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Long) As Integer
 
     ''' <summary>
-    ''' The shortcut sits in the current user's Startup folder and is named after the product, as
-    ''' "&lt;ProductName&gt;.lnk".
+    ''' The shortcut that the "desktop shortcut" option makes sits on the current user's desktop and
+    ''' is named after the product, as "&lt;ProductName&gt;.lnk".
     ''' </summary>
-    Public QuickFindShortCut As String = GetPath(Environment.SpecialFolder.Startup) & "\" & Application.ProductName & ".lnk"
+    Public QuickFindShortCut As String = GetPath(Environment.SpecialFolder.DesktopDirectory) & "\" & Application.ProductName & ".lnk"
     Public LNKShellExPath As String = Application.StartupPath & "\LNKShellEx.exe"
     Public frmMainBounds As Rectangle
     Public C1LastSelectedIndex As Integer
@@ -424,10 +424,12 @@ Public Module Module1
     Public Sub ShowReadme()
         Dim p As String = Application.StartupPath
         Try
-            Dim tmp As String = GetXMLVal("Settings", "Language", GetSysCulture_Index)
+            ' Language 1 is English and 2 German, as the Language menu saves it; without one the
+            ' system's culture (0 English, 1 German) decides.
+            Dim tmp As String = GetXMLVal("Settings", "Language", GetSysCulture_Index() + 1)
             Select Case tmp
-                Case 1, 2 : p = p & "\de\ReadMe.txt"
-                Case 0 : p = p & "\ReadMe.txt"
+                Case 2 : p = p & "\de\ReadMe.txt"
+                Case 1 : p = p & "\ReadMe.txt"
             End Select
             ' When the readme is missing, nothing opens and no message is shown.
             If FileExists(p) = True Then

@@ -86,7 +86,8 @@ Public Class frmChainer
     End Sub
 
     ''' <summary>
-    ''' Removes the selected view and moves every later view down by one, so no gap is left.
+    ''' Removes the selected view and moves every later view down by one, so no gap is left. LastIndex
+    ''' follows the current view down, or stays on a view that still exists when the current one went.
     ''' </summary>
     Private Sub btnDelete_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnDelete.Click
         Dim Index As Integer = cboViews.SelectedIndex
@@ -98,6 +99,8 @@ Public Class frmChainer
             SaveView(i - 1, GetXMLVal(Key, "Description", ""), GetXMLVal(Key, "Folders", ""), CBool(GetXMLVal(Key, "Reverse", CStr(False))), CType(CInt(GetXMLVal(Key, "SortBy", "0")), Sort_By), GetXMLVal(Key, "IconFile", ""))
             RemoveXML_ElementChildren(Key)
         Next
+        Dim Current As Integer = CInt(GetXMLVal("Settings", "LastIndex", CStr(2)))
+        If Current > Index OrElse Current = Last Then SaveXMLVal("Settings", "LastIndex", CStr(Math.Max(Current - 1, 0)))
         LoadViews(Index)
     End Sub
 

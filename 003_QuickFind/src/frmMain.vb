@@ -44,7 +44,6 @@ Partial Public Class frmMain
                     frmMain.Opacity = 1
                 End If
                 frmMain.Visible = False
-                frmMain.WindowState = FormWindowState.Minimized
                 frmMain.ShowInTaskbar = False
             Else
                 ' Command() returns the raw argument text, so only an exact "/s" matches.
@@ -55,7 +54,6 @@ Partial Public Class frmMain
                         frmMain.Opacity = 1
                     End If
                     frmMain.Visible = False
-                    frmMain.WindowState = FormWindowState.Minimized
                     frmMain.ShowInTaskbar = False
                 Else
                     frmMain.FadeIn = True
@@ -269,7 +267,7 @@ Partial Public Class frmMain
         End With
 
         ' Paste is enabled only when the clipboard holds text.
-        CM3.MenuItems(0).Enabled = iData.GetDataPresent(GetType(String))
+        CM3.MenuItems(0).Enabled = iData IsNot Nothing AndAlso iData.GetDataPresent(GetType(String))
 
         CM3.MenuItems(1).Enabled = Tb1.SelectionLength > 0
         CM3.MenuItems(2).Enabled = Tb1.CanUndo
@@ -352,8 +350,8 @@ Partial Public Class frmMain
         Dim ex As Exception
         Try
             Path = CStr(LV.SelectedItems(0).Tag)
-            ' Rebuilt from the folder plus the name Dir finds on disk, so the path carries the
-            ' real casing even when the Tag is in lower case. Any error leaves the dialog unshown.
+            ' Rebuilt from the folder plus the name Dir finds on disk. Any error leaves the dialog
+            ' unshown.
             Path = IO.Path.GetDirectoryName(Path) & "\" & Dir(Path, FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.Archive)
             Select Case M.Index
                 Case 0
@@ -838,7 +836,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Every path shown returns False, so LV_AfterLabelEdit cancels the label edit and the item
     ''' text changes through FSW_EditRenamedFile when the file is renamed. The file is taken from
-    ''' the first selected item.
+    ''' the edited item.
     ''' </summary>
     Function RenameLink(ByVal NewName As String, ByVal Item As ListViewItemEx) As Boolean
         Dim LinkPath As String
@@ -849,10 +847,9 @@ Partial Public Class frmMain
         Dim FiName As String
         Try
             RenameLink = False
-            If LV.SelectedItems.Count = 0 Then Exit Function
-            LinkPath = CStr(LV.SelectedItems(0).Tag)
-            FiName = LV.SelectedItems(0).Text
-            SelectedItemIndex = LV.SelectedItems(0).Index
+            LinkPath = CStr(Item.Tag)
+            FiName = Item.Text
+            SelectedItemIndex = Item.Index
             ext = Path.GetExtension(LinkPath)
             If FileExists(LinkPath) = False Then
                 DeleteOldLink(SelectedItemIndex, Item)
@@ -925,6 +922,16 @@ Partial Public Class frmMain
         ' frmMainReady keeps Resize from saving bounds or changing MinimumSize while Main is still
         ' placing and sizing the form.
         frmMainReady = True
+    End Sub
+    ''' <summary>
+    ''' A hidden start (/s or "start minimized", which Main marks by ShowInTaskbar = False) goes to
+    ''' the tray once the window is shown, the way Escape does.
+    ''' </summary>
+    Private Sub frmMain_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
+        If ShowInTaskbar = False Then
+            Me.WindowState = FormWindowState.Minimized
+            Me.Visible = False
+        End If
     End Sub
     ''' <summary>
     ''' Minimising hides the form so only the tray icon stays. Restoring shows it in the taskbar
@@ -1092,7 +1099,7 @@ Partial Public Class frmMain
     End Sub
     'Wait for the update thread before closing
     Private Sub Timer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer.Tick
-        If t.ThreadState = ThreadState.Stopped Then
+        If Not t.IsAlive Then
             Timer.Stop()
             OnEXIT()
             NotifyIcon1.Visible = False
@@ -1488,6 +1495,7 @@ Partial Public Class frmMain
         Dim ToolTipText As String
         Dim ItemIndex As Integer
         Dim Item As ListViewItemEx
+        If LabelEditing Then Exit Sub
         Try
             Select Case e.KeyCode
                 Case Keys.Enter 'Enter
@@ -1548,7 +1556,8 @@ Partial Public Class frmMain
     Private Sub LV_AfterLabelEdit(ByVal sender As Object, ByVal e As System.Windows.Forms.LabelEditEventArgs) Handles LV.AfterLabelEdit
         Dim newName As String
         newName = e.Label
-        e.CancelEdit = Not RenameLink(newName, CType(LV.SelectedItems(0), ListViewItemEx))
+        LabelEditing = False
+        e.CancelEdit = Not RenameLink(newName, CType(LV.Items(e.Item), ListViewItemEx))
     End Sub
     ''' <summary>
     ''' The tooltip is rebuilt only when the hovered item changes; over empty space GetItemAt
@@ -1621,14 +1630,14 @@ Partial Public Class frmMain
         ModLinks.EnColorTXT = EnColor_txt
         ModLinks.EnColorHLP = EnColor_hlp
         ModLinks.EnColorPDF = EnColor_pdf
-        Lbl_HideLV.BringToFront()
+        Invoke(New MethodInvoker(Sub() Lbl_HideLV.BringToFront()))
 
         ' Two modes share this method. With FirstUpdate the cache file is read from scratch into
         ' AllItems, and entries whose file no longer exists are dropped. Otherwise the items
         ' already in AllItems are checked again in memory. In both modes ListViewItemsCACHE keeps
         ' the previous list until the new one is built.
         If FirstUpdate = True Then
-            SetStatus(Status.statusLoadingCache)
+            Invoke(New MethodInvoker(Sub() SetStatus(Status.statusLoadingCache)))
             AllItems.Clear()
             ModLinks.ListViewItemsCACHE = CType(ModLinks.ListViewItems.Clone, ArrayList)
             ModLinks.ListViewItems.Clear()
@@ -1652,8 +1661,7 @@ Partial Public Class frmMain
                         Dim ItemCreationtimeString As String
                         Dim ItemText As String
                         ' Dir returns the name as stored on disk, including hidden and read-only
-                        ' files, so the display text follows the current casing even when the Tag
-                        ' is lower case.
+                        ' files, so the display text follows the current casing.
                         ItemText = Dir(Itempath, FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.Archive)
                         ItemText = Path.GetFileNameWithoutExtension(ItemText)
                         'Create item
@@ -1741,7 +1749,7 @@ Partial Public Class frmMain
                 ModLinks.ListViewItems.Clear() : AllItems.Clear()
             End If
         Else
-            SetStatus(Status.statusUpdating)
+            Invoke(New MethodInvoker(Sub() SetStatus(Status.statusUpdating)))
 
             ModLinks.ListViewItemsCACHE = CType(ModLinks.ListViewItems.Clone, ArrayList)
 
@@ -1832,13 +1840,15 @@ Partial Public Class frmMain
 
         ModLinks.ListViewItems.AddRange(SortListViewItemsArray(CFG.SortBy, CFG.Reverse))
         ModLinks.ListViewItemsCACHE = CType(ModLinks.ListViewItems.Clone, ArrayList)
-        FindLinks(Tb1.Text, True)
-        Lbl_HideLV.SendToBack()
-        C1LastSelectedIndex = CFG.Index
-        ' SaveCache sets DateOfLastUpdate to now, so the next refresh only works out again the
-        ' files changed after this point.
-        SaveCache()
-        SetItemsCount(-1)
+        Invoke(New MethodInvoker(Sub()
+                                     FindLinks(Tb1.Text, True)
+                                     Lbl_HideLV.SendToBack()
+                                     C1LastSelectedIndex = CFG.Index
+                                     ' SaveCache sets DateOfLastUpdate to now, so the next refresh only works out again the
+                                     ' files changed after this point.
+                                     SaveCache()
+                                     SetItemsCount(-1)
+                                 End Sub))
     End Sub
     ''' <summary>
     ''' Empties the file by opening it for output, then reopens it for random access and writes one
@@ -1939,7 +1949,12 @@ Partial Public Class frmMain
         If FileExists(CStr(item.Tag)) = False Then
             e.CancelEdit = True : Exit Sub
         End If
+        LabelEditing = True
     End Sub
+    ''' <summary>
+    ''' True while an item's label is edited: the keys then belong to the edit box, not to the list.
+    ''' </summary>
+    Dim LabelEditing As Boolean
     ''' <summary>
     ''' Blocked while the loader runs. Also leaves dead-link mode and signals t2 to stop.
     ''' </summary>
@@ -2441,7 +2456,7 @@ Partial Public Class frmMain
                 ' the system's own, as in the watcher's paths.
                 If LCase(ChkPath) Like LCase(OldDirPath) & Path.DirectorySeparatorChar & "*" Then
                     DirC += 1
-                    NewDirPath = Directory.GetParent(NewDirPath).FullName & "\" & Dir(NewDirPath, FileAttribute.Directory)
+                    NewDirPath = Directory.GetParent(NewDirPath).FullName & Path.DirectorySeparatorChar & Dir(NewDirPath, FileAttribute.Directory)
                     ' Only the first match is replaced, ignoring case. For example
                     ' "c:\a\tools\x.lnk" with old "C:\A\Tools" and new "C:\A\Tools2" becomes
                     ' "C:\A\Tools2\x.lnk".

@@ -94,10 +94,21 @@ Public Class ContextMenuTests
     <Fact>
     Public Sub RenameRenamesTheFileAndTheWatcherUpdatesTheItem()
         Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe")
-        OnUI(Sub()
-                 SelectItems(F, "Notes")
-                 Raise(F.LV, "OnAfterLabelEdit", New LabelEditEventArgs(0, "Memo"))
-             End Sub)
+        Assert.Empty(Dialogs(Sub()
+                                 SelectItems(F, "Notes")
+                                 Press(F, Keys.F2)
+                                 ' Mono's edit box, which the list holds inside its item area.
+                                 Dim Hidden As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                                 Dim Items As Object = GetType(ListView).GetField("item_control", Hidden).GetValue(F.LV)
+                                 Dim Box As TextBox = CType(Items.GetType().GetField("edit_text_box", Hidden).GetValue(Items), TextBox)
+                                 Box.Text = "Memo"
+                                 ' Enter reaches the window first (KeyPreview): it belongs to the edit and
+                                 ' launches nothing. The edit ends with nothing selected, as after a click
+                                 ' on empty space, and names its item.
+                                 Press(F, Keys.Enter)
+                                 F.LV.SelectedItems.Clear()
+                                 Raise(Box, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+                             End Sub, "OK"))
         Assert.True(File.Exists(Path.Combine(Desktop, "Memo.lnk")))
         WaitWatchers(F)
         OnUI(Sub()

@@ -23,6 +23,11 @@ Public Module Harness
     Public ReadOnly Shell32Log As String = Path.Combine(Root, "shell32.log")
     Public ReadOnly KeysFile As String = Path.Combine(Root, "keys.txt")
     Private UI As Control
+    ''' <summary>
+    ''' What the program threw on the UI thread (Application.ThreadException); the running test fails
+    ''' with it.
+    ''' </summary>
+    Public UIFailure As Exception
 
     <DllImport("__Internal")>
     Private Function mono_runtime_set_main_args(ByVal argc As Integer, ByVal argv As String()) As Integer
@@ -41,9 +46,8 @@ Public Module Harness
         ' The UI thread must not touch this module before its constructor has ended.
         Dim Ready As New ManualResetEvent(False), Ctl As Control = Nothing
         Dim T As New Thread(Sub()
-                                ' Mono's LinkLabel now and then fails to paint while another thread lays the
-                                ' window out; that is reported here instead of in Mono's exception dialog.
-                                AddHandler Application.ThreadException, Sub(Sender, E) Console.Error.WriteLine("Windows Forms: " & E.Exception.Message)
+                                ' Kept for the test that runs, instead of Mono's exception dialog.
+                                AddHandler Application.ThreadException, Sub(Sender, E) If UIFailure Is Nothing Then UIFailure = E.Exception
                                 Ctl = New Control()
                                 Dim Handle As IntPtr = Ctl.Handle
                                 Ready.Set()
@@ -354,7 +358,15 @@ End Module
 ''' runs the program's module initialisers then, and they read the folders and the exe path).
 ''' </summary>
 Public MustInherit Class ProgramTest
+    Implements IDisposable
+
     Protected Sub New()
         Directory.CreateDirectory(Harness.Root)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Dim Failure As Exception = Harness.UIFailure
+        Harness.UIFailure = Nothing
+        If Failure IsNot Nothing Then Throw New Exception("The program threw on its UI thread", Failure)
     End Sub
 End Class

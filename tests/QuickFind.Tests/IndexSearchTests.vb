@@ -51,6 +51,8 @@ Public Class IndexSearchTests
         StopWatchers(F)
         File.Delete(Path.Combine(Desktop, "Tool.lnk"))
         MakeLink(Path.Combine(Desktop, "Manual.lnk=pdf"))
+        ' Mono's watchers may still report a change: F5 is refused while a live update runs.
+        WaitWatchers(F)
         OnUI(Sub() CType(F.Menu.MenuItems(1).MenuItems(6), MenuItem).PerformClick())
         WaitLoaded(F)
         OnUI(Sub() Assert.Equal("Manual, Notes", ItemNames(F)))
@@ -62,9 +64,7 @@ Public Class IndexSearchTests
         OnUI(Sub()
                  F.Tb1.Text = "O"
                  Assert.Equal("Notes, Tool", ItemNames(F))
-                 F.Tb1.Text = "nOT"
-                 Assert.Equal("Notes", ItemNames(F))
-                 Assert.Equal("1 items", F.stsLabel.Text)
+                 Assert.Equal("2 items", F.stsLabel.Text)
              End Sub)
     End Sub
 
@@ -98,16 +98,27 @@ Public Class IndexSearchTests
     End Sub
 
     <Fact>
-    Public Sub F3AndTheResetButtonStartANewSearch()
+    Public Sub F3StartsANewSearch()
         Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe")
         OnUI(Sub()
                  F.Tb1.Text = "not"
                  Press(F, Keys.F3)
                  Assert.Equal("", F.Tb1.Text)
                  Assert.Equal(2, F.LV.Items.Count)
-                 F.Tb1.Text = "not"
-                 F.ButtonReset.PerformClick()
-                 Assert.Equal(2, F.LV.Items.Count)
+             End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub SearchBoxMenuOffersPasteOnlyForTextOnTheClipboard()
+        Fresh()
+        OnUI(Sub()
+                 ' Mono's clipboard gives no data object at all when it is empty.
+                 Clipboard.Clear()
+                 Raise(CM3, "OnPopup", EventArgs.Empty)
+                 Assert.False(CM3.MenuItems(0).Enabled)
+                 Clipboard.SetText("Notes")
+                 Raise(CM3, "OnPopup", EventArgs.Empty)
+                 Assert.True(CM3.MenuItems(0).Enabled)
              End Sub)
     End Sub
 

@@ -39,17 +39,19 @@ Public Class LnkShellExTests
         ' Each Explorer runs on its own, so their lines come in any order.
         Assert.Equal(String.Join("|", {"", "/", Folder, Folder}), String.Join("|", LogLines(ExplorerLog, 4).OrderBy(Function(L) L, StringComparer.Ordinal)))
 
-        ' An installer folder "X:\...\{GUID}" (here below a folder named "C:") opens the
-        ' InstallLocation of its uninstall entry, or itself without one.
+        ' An installer folder "X:\...\{GUID}" (here below a folder named "C:"), or a file in it, opens
+        ' the InstallLocation of its uninstall entry, or the folder itself without one.
         Dim Guid As String = "{" & System.Guid.NewGuid().ToString().ToUpper() & "}"
         Dim Installer As String = Root & "/C:\Setup\" & Guid
         Directory.CreateDirectory(Installer)
+        File.WriteAllText(Installer & "\setup.exe", "x")
         Dim Uninstall As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Uninstall\" & Guid
         QuickFind_DLL.modMain.ShowLinkTargets(Installer)
         Registry.LocalMachine.CreateSubKey(Uninstall).SetValue("InstallLocation", "C:\Programs\App")
         QuickFind_DLL.modMain.ShowLinkTargets(Installer)
+        QuickFind_DLL.modMain.ShowLinkTargets(Installer & "\setup.exe")
         Registry.LocalMachine.DeleteSubKeyTree(Uninstall)
-        Assert.Equal(String.Join("|", {Installer, "C:\Programs\App"}), String.Join("|", LogLines(ExplorerLog, 2).OrderBy(Function(L) L, StringComparer.Ordinal)))
+        Assert.Equal(String.Join("|", {Installer, "C:\Programs\App", "C:\Programs\App"}), String.Join("|", LogLines(ExplorerLog, 3).OrderBy(Function(L) L, StringComparer.Ordinal)))
     End Sub
 
 End Class

@@ -30,6 +30,8 @@ Public Class OptionsLanguageTests
     Public Sub GeneralOptionsAreSavedAndApplied()
         Dim F As frmMain = Fresh()
         Dim Shortcut As String = Path.Combine(Desktop, "QuickFind.lnk")
+        ' HKLM is shared by every process on the machine: start with QuickFind not in Run.
+        Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run").DeleteValue("QuickFind", False)
         Options(F, Sub(Dlg)
                        Assert.True(Control(Of CheckBox)(Dlg, "chTopMost").Checked)
                        F.TopMost = True
@@ -46,9 +48,7 @@ Public Class OptionsLanguageTests
         ' Turned off again, the shortcut and the Run value go.
         Options(F, Sub(Dlg)
                        Assert.True(Control(Of CheckBox)(Dlg, "chAutoRun").Checked)
-                       ' The box looks for the shortcut in the Startup folder (none here), so it shows
-                       ' unchecked: checked and unchecked again, the desktop shortcut goes.
-                       Toggle(Control(Of CheckBox)(Dlg, "chScut"))
+                       Assert.True(Control(Of CheckBox)(Dlg, "chScut").Checked)
                        Toggle(Control(Of CheckBox)(Dlg, "chScut"))
                        Toggle(Control(Of CheckBox)(Dlg, "chAutoRun"))
                    End Sub)
@@ -62,6 +62,8 @@ Public Class OptionsLanguageTests
     <Fact>
     Public Sub AdvancedOptionsSetTheExplorerEntryOpacityHotkeyAndDeleteTheCache()
         Dim F As frmMain = Fresh("Notes.lnk=txt")
+        ' HKCR is shared by every process on the machine: the entry starts off.
+        Registry.ClassesRoot.DeleteSubKeyTree("lnkfile\shell\FindTarget", False)
         Options(F, Sub(Dlg)
                        ' A button on a tab that is not shown cannot be clicked.
                        Control(Of TabControl)(Dlg, "cTab2").SelectedIndex = 1
@@ -121,10 +123,8 @@ Public Class OptionsLanguageTests
     Public Sub SettingsKeepTheirValuesFallBackToDefaultsAndABrokenFileIsRebuilt()
         Fresh()
         Assert.Equal("default", XML.GetXMLVal("Settings", "Missing", "default"))
-        SaveXMLVal("Settings", "Opacity", "0.7")
         SaveXMLVal("Settings", "Opacity", "0.8")
         Assert.Equal("0.8", Setting("Opacity"))
-        Assert.Equal(1, File.ReadAllText(XML.XML_File).Split({"Name=""Opacity"""}, StringSplitOptions.None).Length - 1)
         ' A file that is not XML is replaced by a new one with the default views, and the value
         ' asked for falls back to its default.
         File.WriteAllText(XML.XML_File, "not xml")

@@ -55,19 +55,48 @@ Public Class StartExitTests
             WaitFor(Function() File.Exists(Path.Combine(Config, "Cache.qch")))
             ' The program may be writing Settings.xml while it is read.
             WaitFor(Function() Enumerable.Range(0, 5).All(Function(View) File.ReadAllText(Path.Combine(Config, "Settings.xml")).Contains("<CustomView" & View & ">")))
-            ' File > Exit, clicked where the menu bar and the File menu show it.
-            Dim Window As String = ""
-            WaitFor(Function()
-                        Window = NewWindows(Before)
-                        Return Window <> ""
-                    End Function)
-            Dim Geometry() As String = Xdotool("getwindowgeometry --shell " & Window).Split({vbLf}, StringSplitOptions.None)
-            Dim X As Integer = CInt(Geometry(1).Substring(2)), Y As Integer = CInt(Geometry(2).Substring(2))
-            Xdotool("mousemove " & (X + 15) & " " & (Y + 10) & " click 1")
-            Thread.Sleep(1000)
-            Xdotool("mousemove " & (X + 38) & " " & (Y + 74) & " click 1")
+            FileExit(Before)
             Assert.True(App.WaitForExit(20000))
         End Using
+        AssertBoundsAndCacheSaved()
+    End Sub
+
+    <Fact>
+    Public Sub ExitDuringAnUpdateWaitsForItThenSavesBoundsAndCache()
+        ' A pipe named like a link holds the index until something is written to it; the link in the
+        ' subfolder comes after it, where the update sees that it is to stop.
+        Directory.CreateDirectory(Path.Combine(Home, "Desktop", "Sub"))
+        MakeLink(Path.Combine(Home, "Desktop", "Sub", "Notes.lnk=txt"))
+        Dim Slow As String = Path.Combine(Home, "Desktop", "Slow.lnk")
+        Process.Start("mkfifo", """" & Slow & """").WaitForExit()
+        Dim Before As String = Xdotool("search --onlyvisible --name ^QuickFind$")
+        Using App As Process = Start()
+            FileExit(Before)
+            Assert.False(App.WaitForExit(2000))
+            ' Opened and closed for writing, the pipe gives the update an empty file.
+            File.OpenWrite(Slow).Dispose()
+            Assert.True(App.WaitForExit(20000))
+        End Using
+        AssertBoundsAndCacheSaved()
+    End Sub
+
+    ''' <summary>
+    ''' File > Exit, clicked where the menu bar and the File menu show it.
+    ''' </summary>
+    Private Sub FileExit(ByVal Before As String)
+        Dim Window As String = ""
+        WaitFor(Function()
+                    Window = NewWindows(Before)
+                    Return Window <> ""
+                End Function)
+        Dim Geometry() As String = Xdotool("getwindowgeometry --shell " & Window).Split({vbLf}, StringSplitOptions.None)
+        Dim X As Integer = CInt(Geometry(1).Substring(2)), Y As Integer = CInt(Geometry(2).Substring(2))
+        Xdotool("mousemove " & (X + 15) & " " & (Y + 10) & " click 1")
+        Thread.Sleep(1000)
+        Xdotool("mousemove " & (X + 38) & " " & (Y + 74) & " click 1")
+    End Sub
+
+    Private Sub AssertBoundsAndCacheSaved()
         Dim Saved As String = File.ReadAllText(Path.Combine(Config, "Settings.xml"))
         Assert.Contains("Name=""frmMainLeft""", Saved)
         Assert.Contains("Name=""frmMainHeight""", Saved)
@@ -75,18 +104,20 @@ Public Class StartExitTests
     End Sub
 
     <Fact>
-    Public Sub ASecondStartJustEnds()
-        Dim Before As String = Xdotool("search --onlyvisible --name ^QuickFind$")
-        Using App As Process = Start("/s")
-            WaitFor(Function() File.Exists(Path.Combine(Config, "Cache.qch")))
-            ' Without a window manager (none runs here) /s leaves the window unmapped, in the tray only.
-            Assert.Equal("", NewWindows(Before))
-            Using Second As Process = Start()
-                Assert.True(Second.WaitForExit(20000))
-            End Using
-            Assert.False(App.HasExited)
-            App.Kill()
-        End Using
+    Public Sub AHiddenStartLeavesOnlyTheTrayIconAndASecondStartJustEnds()
+        WithWindowManager(Sub()
+                              Dim Before As String = Xdotool("search --onlyvisible --name ^QuickFind$")
+                              Using App As Process = Start("/s")
+                                  WaitFor(Function() File.Exists(Path.Combine(Config, "Cache.qch")))
+                                  Thread.Sleep(1000)
+                                  Assert.Equal("", NewWindows(Before))
+                                  Using Second As Process = Start()
+                                      Assert.True(Second.WaitForExit(20000))
+                                  End Using
+                                  Assert.False(App.HasExited)
+                                  App.Kill()
+                              End Using
+                          End Sub)
     End Sub
 
 End Class

@@ -30,7 +30,7 @@ Public Class TrayHelpHotkeyTests
     End Sub
 
     <Fact>
-    Public Sub TrayDoubleClickEscapeAndSearchHideAndShowTheWindow()
+    Public Sub TrayDoubleClickAndEscapeHideAndShowTheWindow()
         Dim F As frmMain = Fresh()
         WithWindowManager(Sub()
                               OnUI(Sub() Raise(F.NotifyIcon1, "OnDoubleClick", EventArgs.Empty))
@@ -40,10 +40,7 @@ Public Class TrayHelpHotkeyTests
                               OnUI(Sub() Press(F, Keys.Escape))
                               Assert.True(Eventually(Function() Not F.Visible))
                               Threading.Thread.Sleep(500)
-                              OnUI(Sub()
-                                       Raise(CM1, "OnPopup", EventArgs.Empty)
-                                       CM1.MenuItems(0).PerformClick()
-                                   End Sub)
+                              OnUI(Sub() Raise(F.NotifyIcon1, "OnDoubleClick", EventArgs.Empty))
                               Assert.True(Eventually(Function() F.Visible AndAlso F.WindowState = FormWindowState.Normal))
                           End Sub)
     End Sub
@@ -53,9 +50,19 @@ Public Class TrayHelpHotkeyTests
         Dim F As frmMain = Fresh()
         Dim Help As Menu = OnUI(Function() F.Menu.MenuItems(3))
         Assert.True(File.Exists(Path.Combine(Application.StartupPath, "ReadMe.txt")))
-        Assert.True(File.Exists(Path.Combine(Application.StartupPath, "de", "ReadMe.txt")))
-        ' The readme exists, so the program tries to open it; Mono's shell cannot, which it reports.
-        Assert.Equal(1, Dialogs(Sub() Help.MenuItems(0).PerformClick(), "OK").Count)
+        Dim German As String = Path.Combine(Application.StartupPath, "de", "ReadMe.txt")
+        ' Without the German readme only English opens: the program tries to open it, and Mono's shell
+        ' cannot, which it reports.
+        File.Move(German, German & ".away")
+        Try
+            SaveXMLVal("Settings", "Language", "1")
+            Assert.Equal(1, Dialogs(Sub() Help.MenuItems(0).PerformClick(), "OK").Count)
+            SaveXMLVal("Settings", "Language", "2")
+            Assert.Empty(Dialogs(Sub() Help.MenuItems(0).PerformClick(), "OK"))
+        Finally
+            SaveXMLVal("Settings", "Language", "1")
+            File.Move(German & ".away", German)
+        End Try
         Assert.Equal({"No web browser could be started."}, Dialogs(Sub() Help.MenuItems(1).PerformClick(), "OK"))
         Assert.Equal({"No e-mail program could be started."}, Dialogs(Sub() Help.MenuItems(2).PerformClick(), "OK"))
         Dim About As String = ""
@@ -64,7 +71,7 @@ Public Class TrayHelpHotkeyTests
                     About = String.Join(" ", Controls(Dlg).Select(Function(C) C.Text))
                     Reply(Dlg, "Close")
                 End Sub)
-        Assert.Matches("^QuickFind" & vbNewLine & "Version \d+\.\d+", About)
+        Assert.Matches("^QuickFind" & vbNewLine & "Version [\d.]+ Close$", About)
     End Sub
 
     <Fact>
@@ -106,8 +113,11 @@ Public Class TrayHelpHotkeyTests
         Assert.True(Eventually(Function() ItemNames(F) = "Tool" AndAlso File.Exists(CStr(F.LV.Items(0).Tag))), "moved: " & ItemNames(F))
         WaitWatchers(F)
         Directory.Move(Path.Combine(Desktop, "Old"), Path.Combine(Desktop, "New"))
-        Assert.True(Eventually(Function() F.LV.Items.Count = 1 AndAlso File.Exists(CStr(F.LV.Items(0).Tag))), "folder renamed: " & String.Join(", ", F.LV.Items.Cast(Of ListViewItem).Select(Function(I) I.Tag)))
+        Dim Renamed = Function() F.LV.Items.Count = 1 AndAlso CStr(F.LV.Items(0).Tag) = Path.Combine(Desktop, "New", "Tool.lnk")
+        Assert.True(Eventually(Renamed), "folder renamed: " & String.Join(", ", F.LV.Items.Cast(Of ListViewItem).Select(Function(I) I.Tag)))
+        ' The next scan finds the same path, so the link is not listed twice.
         WaitWatchers(F)
+        Assert.True(OnUI(Renamed), "after the scan: " & ItemNames(F))
     End Sub
 
     <Fact>

@@ -65,6 +65,8 @@ Public Class ViewsTests
                 End Sub)
         Assert.Equal("Mine 0;7 2 True", String.Join(" ", {"Description", "Folders", "SortBy", "Reverse"}.Select(Function(N) XML.GetXMLVal("CustomView4", N, ""))))
         Assert.Equal("", XML.GetXMLVal("CustomView5", "Description", ""))
+        ' The current view (2, "Desktop & Start menu") moved down with the others.
+        Assert.Equal("1", Setting("LastIndex"))
     End Sub
 
     <Fact>
