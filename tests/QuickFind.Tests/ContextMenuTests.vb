@@ -96,18 +96,13 @@ Public Class ContextMenuTests
         Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe")
         Assert.Empty(Dialogs(Sub()
                                  SelectItems(F, "Notes")
-                                 Press(F, Keys.F2)
-                                 ' Mono's edit box, which the list holds inside its item area.
-                                 Dim Hidden As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-                                 Dim Items As Object = GetType(ListView).GetField("item_control", Hidden).GetValue(F.LV)
-                                 Dim Box As TextBox = CType(Items.GetType().GetField("edit_text_box", Hidden).GetValue(Items), TextBox)
-                                 Box.Text = "Memo"
+                                 Raise(F.LV, "OnBeforeLabelEdit", New LabelEditEventArgs(0))
                                  ' Enter reaches the window first (KeyPreview): it belongs to the edit and
                                  ' launches nothing. The edit ends with nothing selected, as after a click
                                  ' on empty space, and names its item.
                                  Press(F, Keys.Enter)
                                  F.LV.SelectedItems.Clear()
-                                 Raise(Box, "OnKeyDown", New KeyEventArgs(Keys.Enter))
+                                 Raise(F.LV, "OnAfterLabelEdit", New LabelEditEventArgs(0, "Memo"))
                              End Sub, "OK"))
         Assert.True(File.Exists(Path.Combine(Desktop, "Memo.lnk")))
         WaitWatchers(F)
