@@ -1214,14 +1214,19 @@ Partial Public Class frmMain
         ' set by NewSearch, stops the scan and restores the full list. Only .lnk files are
         ' checked, and an empty target is skipped.
         Dim tmpItems As New ArrayList
-        Tb1.ReadOnly = True
-        Tb1.Text = "<" & GetLngStringByName("String_FindOldAbort") & ">"
-        Lbl_HideLV.BringToFront()
+        ' Controls change on the window's own thread, as in Loadcache.
+        Invoke(New MethodInvoker(Sub()
+                                     Tb1.ReadOnly = True
+                                     Tb1.Text = "<" & GetLngStringByName("String_FindOldAbort") & ">"
+                                     Lbl_HideLV.BringToFront()
+                                 End Sub))
         For i As Integer = 0 To ModLinks.ListViewItems.Count - 1
             If Thread_FindOLD_ABORT = True Then
                 Thread_FindOLD_ABORT = False
-                FindLinks("")
-                Lbl_HideLV.SendToBack()
+                Invoke(New MethodInvoker(Sub()
+                                             FindLinks("")
+                                             Lbl_HideLV.SendToBack()
+                                         End Sub))
                 t2.Abort() : Exit Sub
             End If
             Dim Item As ListViewItemEx
@@ -1245,23 +1250,25 @@ Partial Public Class frmMain
                 End If
             End If
         Next
-        If tmpItems.Count > 0 Then
-            LV.BeginUpdate()
-            LV.Items.Clear()
-            LV.Items.AddRange(CType(tmpItems.ToArray(GetType(ListViewItemEx)), ListViewItem()))
-            LV.EndUpdate()
-            tmpItems.Clear()
-            SetItemsCount(-1)
-            LV.SelectedItems.Clear()
-            Lbl_HideLV.SendToBack()
-            LV.Items(0).Selected = True
-        Else
-            ' When no dead links are found, the normal search view comes back before the message
-            ' is shown.
-            NewSearch()
-            Lbl_HideLV.SendToBack()
-            MsgBox(GetLngStringByName("String_NoDead"), CType(MsgBoxStyle.Information + MsgBoxStyle.OkOnly, MsgBoxStyle))
-        End If
+        Invoke(New MethodInvoker(Sub()
+                                     If tmpItems.Count > 0 Then
+                                         LV.BeginUpdate()
+                                         LV.Items.Clear()
+                                         LV.Items.AddRange(CType(tmpItems.ToArray(GetType(ListViewItemEx)), ListViewItem()))
+                                         LV.EndUpdate()
+                                         tmpItems.Clear()
+                                         SetItemsCount(-1)
+                                         LV.SelectedItems.Clear()
+                                         Lbl_HideLV.SendToBack()
+                                         LV.Items(0).Selected = True
+                                     Else
+                                         ' When no dead links are found, the normal search view comes back before the message
+                                         ' is shown.
+                                         NewSearch()
+                                         Lbl_HideLV.SendToBack()
+                                         MsgBox(GetLngStringByName("String_NoDead"), CType(MsgBoxStyle.Information + MsgBoxStyle.OkOnly, MsgBoxStyle))
+                                     End If
+                                 End Sub))
     End Sub
 
     ''' <summary>

@@ -288,6 +288,20 @@ Public Module Harness
     End Sub
 
     ''' <summary>
+    ''' Shows the main window, Normal, under the window manager that runs now: an earlier test's may
+    ''' have left it minimised and hidden, and a window that was shown before this one started is
+    ''' taken in only when it is shown anew.
+    ''' </summary>
+    Public Sub ShowNormal(ByVal F As QuickFind.frmMain)
+        OnUI(Sub()
+                 F.Visible = False
+                 F.Visible = True
+                 F.WindowState = FormWindowState.Normal
+             End Sub)
+        Assert.True(Eventually(Function() F.Visible AndAlso F.WindowState = FormWindowState.Normal))
+    End Sub
+
+    ''' <summary>
     ''' Runs Work, which opens a popup menu of Owner's window and tracks it until it closes; the menu
     ''' is closed at once and handed to Pick afterwards.
     ''' </summary>

@@ -18,6 +18,7 @@ Public Class LaunchTests
     Public Sub EnterLaunchesTheSelectedLinkRemembersItAndMinimises()
         Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe")
         WithWindowManager(Sub()
+                              ShowNormal(F)
                               ' Mono's shell cannot open documents, so ExecuteLink reports that, and the launch is still kept.
                               Dim Shown As List(Of String) = Dialogs(Sub()
                                                                          SelectItems(F, "Notes")

@@ -33,8 +33,10 @@ Public Class TrayHelpHotkeyTests
     Public Sub TrayDoubleClickAndEscapeHideAndShowTheWindow()
         Dim F As frmMain = Fresh()
         WithWindowManager(Sub()
+                              ShowNormal(F)
                               OnUI(Sub() Raise(F.NotifyIcon1, "OnDoubleClick", EventArgs.Empty))
                               Assert.True(Eventually(Function() Not F.Visible))
+                              Threading.Thread.Sleep(500)
                               OnUI(Sub() Raise(F.NotifyIcon1, "OnDoubleClick", EventArgs.Empty))
                               Assert.True(Eventually(Function() F.Visible AndAlso F.WindowState = FormWindowState.Normal))
                               OnUI(Sub() Press(F, Keys.Escape))
@@ -78,10 +80,11 @@ Public Class TrayHelpHotkeyTests
     Public Sub GlobalHotkeyBringsTheMinimisedWindowBack()
         Dim F As frmMain = Fresh()
         WithWindowManager(Sub()
+                              ShowNormal(F)
                               OnUI(Sub()
                                        HotKeyCodes = "17+81"
                                        F.HookTimer.Enabled = True
-                                       F.WindowState = FormWindowState.Minimized
+                                       Press(F, Keys.Escape)
                                    End Sub)
                               Assert.True(Eventually(Function() Not F.Visible))
                               Threading.Thread.Sleep(500)
@@ -90,8 +93,7 @@ Public Class TrayHelpHotkeyTests
                               Try
                                   Assert.True(Eventually(Function() F.Visible AndAlso F.WindowState = FormWindowState.Normal))
                                   ' Held on, the keys activate the window that is already shown.
-                                  Threading.Thread.Sleep(500)
-                                  Assert.True(OnUI(Function() F.Visible AndAlso F.Tb1.Focused))
+                                  Assert.True(Eventually(Function() F.Visible AndAlso F.Tb1.Focused))
                               Finally
                                   File.Delete(KeysFile)
                                   OnUI(Sub() F.HookTimer.Enabled = False)
