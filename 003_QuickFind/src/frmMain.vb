@@ -925,12 +925,15 @@ Partial Public Class frmMain
     End Sub
     ''' <summary>
     ''' A hidden start (/s or "start minimized", which Main marks by ShowInTaskbar = False) goes to
-    ''' the tray once the window is shown, the way Escape does.
+    ''' the tray once the window is shown, the way Escape does. Mono raises Shown before it counts
+    ''' the form as shown, so the hiding runs after Shown returns.
     ''' </summary>
     Private Sub frmMain_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         If ShowInTaskbar = False Then
-            Me.WindowState = FormWindowState.Minimized
-            Me.Visible = False
+            BeginInvoke(New MethodInvoker(Sub()
+                                              Me.WindowState = FormWindowState.Minimized
+                                              Me.Visible = False
+                                          End Sub))
         End If
     End Sub
     ''' <summary>
@@ -1095,6 +1098,10 @@ Partial Public Class frmMain
         End If
         Me.Visible = False
         NotifyIcon1.Visible = False
+        ' Message boxes the window still owns would otherwise be finalized after End.
+        For Each Owned As Form In Me.OwnedForms
+            Owned.Dispose()
+        Next
         End
     End Sub
     'Wait for the update thread before closing
@@ -1596,6 +1603,8 @@ Partial Public Class frmMain
 
         Dim CFG As _SortOrder = ModLinks.CurrentView
         Dim Folders As String = CFG.Folders
+        ' An empty list scans Search_In 0, as Proc_GetAllLinks does.
+        If Folders = "" Then Folders = "0"
         Dim Resize As Boolean = True
 
         ' Every watcher is switched off for the whole load. This method never switches them back
@@ -2603,6 +2612,10 @@ Partial Public Class frmMain
         If t.ThreadState = ThreadState.Running Then Exit Sub
         Dim chn As New frmChainer
         chn.ShowDialog(CType(Me, Form))
+        ' The dialog may have changed or deleted the current view: load the one LastIndex names.
+        GetCurrentViewByIndex(CInt(GetXMLVal("Settings", "LastIndex", CStr(2))))
+        ModLinks.FirstUpdate = False
+        Call ThreadLoadcache()
     End Sub
     Public Sub ShowInfoDialog()
         Dim Ifd As New frmInfo

@@ -23,6 +23,7 @@ Public Class StartExitTests
         Directory.CreateDirectory(Path.Combine(Home, "Desktop"))
         Dim Info As New ProcessStartInfo("mono", """" & Application.ExecutablePath & """ " & Args)
         Info.UseShellExecute = False
+        Info.RedirectStandardError = True
         Info.EnvironmentVariables("XDG_CONFIG_HOME") = Path.Combine(Home, "config")
         Info.EnvironmentVariables("XDG_DESKTOP_DIR") = Path.Combine(Home, "Desktop")
         Info.EnvironmentVariables("TMPDIR") = Home
@@ -55,8 +56,14 @@ Public Class StartExitTests
             WaitFor(Function() File.Exists(Path.Combine(Config, "Cache.qch")))
             ' The program may be writing Settings.xml while it is read.
             WaitFor(Function() Enumerable.Range(0, 5).All(Function(View) File.ReadAllText(Path.Combine(Config, "Settings.xml")).Contains("<CustomView" & View & ">")))
+            ' A message box closed before the exit ("No dead links found.") must not throw after End.
+            Xdotool("windowfocus --sync " & NewWindows(Before) & " key F4")
+            WaitFor(Function() NewWindows(Before).Contains(vbLf))
+            Xdotool("key Return")
+            WaitFor(Function() Not NewWindows(Before).Contains(vbLf))
             FileExit(Before)
             Assert.True(App.WaitForExit(20000))
+            Assert.DoesNotContain("Unhandled Exception", App.StandardError.ReadToEnd())
         End Using
         AssertBoundsAndCacheSaved()
     End Sub
@@ -108,6 +115,10 @@ Public Class StartExitTests
         WithWindowManager(Sub()
                               Dim Before As String = Xdotool("search --onlyvisible --name ^QuickFind$")
                               Using App As Process = Start("/s")
+                                  ' A slow window manager (openbox paused) still leaves the window hidden.
+                                  Process.Start("pkill", "-STOP -x openbox").WaitForExit()
+                                  Thread.Sleep(4000)
+                                  Process.Start("pkill", "-CONT -x openbox").WaitForExit()
                                   WaitFor(Function() File.Exists(Path.Combine(Config, "Cache.qch")))
                                   Thread.Sleep(1000)
                                   Assert.Equal("", NewWindows(Before))

@@ -19,7 +19,7 @@ Public Class ViewsTests
     <Fact>
     Public Sub TheViewLinkListsTheSavedViewsUntilTheFirstGapAndSwitchesToOne()
         Dim F As frmMain = Fresh("Notes.lnk=txt")
-        SaveView(5, "Mine", "7", False, Sort_By.FileName, "")
+        SaveView(5, "Mine", "", False, Sort_By.FileName, "")
         SaveView(7, "After a gap", "0", False, Sort_By.FileName, "")
         Dim Texts As String = ""
         Popup(F, Sub() Raise(F.LinkLabel1, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(F.LinkLabel1.Links(0))),
@@ -35,6 +35,12 @@ Public Class ViewsTests
                  Assert.Equal("> Favorites", F.LinkLabel1.Text)
                  Assert.Equal("", ItemNames(F))
              End Sub)
+        ' A view with no folder ticked lists the Desktop, and opening it adds no link a second time.
+        For Each View As Integer In {5, 5, 0}
+            Popup(F, Sub() Raise(F.LinkLabel1, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(F.LinkLabel1.Links(0))), Sub(Menu) Menu.MenuItems(View).PerformClick())
+            WaitLoaded(F)
+            OnUI(Sub() Assert.Equal("Notes", ItemNames(F)))
+        Next
         OnUI(Sub()
                  GetCurrentViewByIndex(2)
                  SaveXMLVal("Settings", "LastIndex", "2")
@@ -61,12 +67,19 @@ Public Class ViewsTests
                     Views.SelectedIndex = 1
                     Reply(Dlg, "Delete")
                     Assert.Equal("Desktop, Desktop & Start menu, Favorites, Recent documents, Mine, <New view>", String.Join(", ", Views.Items.Cast(Of String)))
+                    ' The current view, changed here, is what the window shows once the dialog closes.
+                    Views.SelectedIndex = 1
+                    Controls(Dlg).OfType(Of TextBox).First().Text = "Both"
+                    Controls(Dlg).OfType(Of ComboBox).Last().SelectedIndex = Sort_By.DateCreated
+                    Reply(Dlg, "Save")
                     Reply(Dlg, "Close")
                 End Sub)
         Assert.Equal("Mine 0;7 2 True", String.Join(" ", {"Description", "Folders", "SortBy", "Reverse"}.Select(Function(N) XML.GetXMLVal("CustomView4", N, ""))))
         Assert.Equal("", XML.GetXMLVal("CustomView5", "Description", ""))
         ' The current view (2, "Desktop & Start menu") moved down with the others.
         Assert.Equal("1", Setting("LastIndex"))
+        WaitLoaded(F)
+        OnUI(Sub() Assert.Equal("> Both 2", F.LinkLabel1.Text & " " & CInt(CurrentView.SortBy)))
     End Sub
 
     <Fact>
