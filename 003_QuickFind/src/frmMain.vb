@@ -1587,9 +1587,7 @@ Partial Public Class frmMain
             If ToolTipItem Is Item Then
             Else
                 ToolTipItem = Item
-                ToolTip1.Active = False
                 ShowLVToolTip()
-                ToolTip1.Active = True
             End If
         End If
     End Sub
