@@ -9,14 +9,14 @@
 #include <stdio.h>
 #include <stdlib.h>
 
-int GetAsyncKeyState(long long vKey)
+int GetAsyncKeyState(int vKey)
 {
     const char *name = getenv("USER32_KEYS");
     FILE *f = name ? fopen(name, "r") : NULL;
-    long long code;
+    int code;
     int down = 0;
     if (!f) return 0;
-    while (!down && fscanf(f, "%lld", &code) == 1) down = (code == vKey);
+    while (!down && fscanf(f, "%d", &code) == 1) down = (code == vKey);
     fclose(f);
     return down ? 0x8000 : 0;
 }

@@ -44,20 +44,22 @@ Public Module modMain
                 ' catch below sets it.
                 zFolder = ""
                 Try
-                    ProgrammFolder = CType(Registry.LocalMachine.OpenSubKey(keyPath).GetValue("InstallLocation"), String)
-                    If ProgrammFolder = "" Then
-                        DisplayName = CType(Registry.LocalMachine.OpenSubKey(keyPath).GetValue("DisplayName"), String)
-                        ProgrammNames = System.IO.Directory.GetDirectories(GetPath(Environment.SpecialFolder.ProgramFiles))
-                        zFolder = FindProgrammNameFolderPath(DisplayName, ProgrammNames)
-                        If zFolder = "" Then
-                            Publisher = CType(Registry.LocalMachine.OpenSubKey(keyPath).GetValue("Publisher"), String)
-                            zFolder = FindProgrammNameFolderPath(Publisher, ProgrammNames)
+                    Using UninstallKey As RegistryKey = Registry.LocalMachine.OpenSubKey(keyPath)
+                        ProgrammFolder = CType(UninstallKey.GetValue("InstallLocation"), String)
+                        If ProgrammFolder = "" Then
+                            DisplayName = CType(UninstallKey.GetValue("DisplayName"), String)
+                            ProgrammNames = System.IO.Directory.GetDirectories(GetPath(Environment.SpecialFolder.ProgramFiles))
+                            zFolder = FindProgrammNameFolderPath(DisplayName, ProgrammNames)
+                            If zFolder = "" Then
+                                Publisher = CType(UninstallKey.GetValue("Publisher"), String)
+                                zFolder = FindProgrammNameFolderPath(Publisher, ProgrammNames)
+                            End If
                         End If
-                    End If
+                    End Using
 
-                    ' Any dot after a backslash is taken as a file path and cut to its folder,
-                    ' e.g. "C:\App\app.exe" becomes "C:\App".
-                    If ProgrammFolder Like "*\*.*" Then
+                    ' A dot after a backslash, in a path that is no existing folder, is taken as a
+                    ' file path and cut to its folder, e.g. "C:\App\app.exe" becomes "C:\App".
+                    If ProgrammFolder Like "*\*.*" AndAlso Not DirectoryExists(ProgrammFolder) Then
                         ProgrammFolder = System.IO.Path.GetDirectoryName(ProgrammFolder)
                     End If
 

@@ -172,13 +172,14 @@ Public Class MenuItemEx
         ' Measured in bold so an item drawn bold as Default still fits; 14 px is added as
         ' padding.
         e.ItemWidth = CInt(e.Graphics.MeasureString(AppendShortcut, newFont).Width) + 14
+        newFont.Dispose()
     End Sub 'MeasureItem
 
     Protected Overrides Sub OnDrawItem(ByVal e As System.Windows.Forms.DrawItemEventArgs)
         MyBase.OnDrawItem(e)
         Dim g As Graphics = e.Graphics
-        Dim brusHighlight As Brush = New SolidBrush(Color.White)
-        Dim shortcutBrush As Brush = New SolidBrush(SystemColors.MenuText)
+        Dim brusHighlight As Brush
+        Dim shortcutBrush As Brush
         Dim shortcutFormat As New StringFormat(StringFormatFlags.DirectionRightToLeft)
         Dim brusGradient As Brush
         Dim penBorder As Pen = New Pen(System.Drawing.Color.DarkBlue)
@@ -218,6 +219,8 @@ Public Class MenuItemEx
         ' disabled-and-selected rows use grey tones instead.
         If (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
             'Disabled states also include selected = 1, so check for disabled first
+            brusHighlight.Dispose()
+            penBorder.Dispose()
             If (e.State And DrawItemState.Disabled) = DrawItemState.Disabled Then
                 brusHighlight = New SolidBrush(Color.FromArgb(240, 240, 240))
                 penBorder = New Pen(Color.FromArgb(199, 199, 199))
@@ -227,7 +230,7 @@ Public Class MenuItemEx
                 penBorder = New Pen(Color.FromArgb(0, 50, 150))
 
             End If
-            g.FillRectangle(New SolidBrush(SystemColors.Control), nLeft, nTop, 20, nHeight)
+            g.FillRectangle(SystemBrushes.Control, nLeft, nTop, 20, nHeight)
             g.FillRectangle(brusHighlight, e.Bounds)
             'Draw the outline of the menu item
             g.DrawRectangle(penBorder, nLeft, nTop, nWidth - 1, nHeight - 1)
@@ -245,10 +248,12 @@ Public Class MenuItemEx
         End If
 
         If (e.State And DrawItemState.Disabled) = DrawItemState.Disabled Then
+            shortcutBrush.Dispose()
             shortcutBrush = New SolidBrush(SystemColors.GrayText)
         End If
 
         If (e.State And DrawItemState.Default) = DrawItemState.Default Then
+            newFont.Dispose()
             newFont = New Font(Font, FontStyle.Bold)
         End If
 
@@ -370,7 +375,8 @@ Public Class MenuItemEx2
         End If
 
         'Change width of the menu item
-        e.ItemWidth = CType(e.Graphics.MeasureString(Text, Font).Width, Int32)
+        ' The text is drawn 7 px in, so the width makes room for that offset.
+        e.ItemWidth = CType(e.Graphics.MeasureString(Text, Font).Width, Int32) + 7
     End Sub
 
     Protected Overrides Sub OnDrawItem(ByVal e As System.Windows.Forms.DrawItemEventArgs)
@@ -413,6 +419,7 @@ Public Class MenuItemEx2
 
             g.FillRectangle(background, rect)
             g.DrawRectangle(penBorder, nLeft, nTop, nWidth - 1, nHeight - 1)
+            background.Dispose()
 
         ElseIf (e.State And DrawItemState.Selected) = DrawItemState.Selected Then
             If (e.State And DrawItemState.Disabled) <> DrawItemState.Disabled Then
@@ -424,14 +431,15 @@ Public Class MenuItemEx2
                 penBorder = New Pen(Color.FromArgb(199, 199, 199))
             End If
 
+            background.Dispose()
             'Fill with hilight
             g.FillRectangle(Brushes.White, rect)
-            g.DrawRectangle(New Pen(SystemColors.ControlDark), nLeft, nTop, nWidth - 1, nHeight - 1)
-            g.DrawLine(New Pen(Color.White), nLeft + 1, nTop + nHeight - 1, rect.Right - 2, nTop + nHeight - 1)
+            g.DrawRectangle(SystemPens.ControlDark, nLeft, nTop, nWidth - 1, nHeight - 1)
+            g.DrawLine(Pens.White, nLeft + 1, nTop + nHeight - 1, rect.Right - 2, nTop + nHeight - 1)
 
         Else
-            ' System brush: disposing it throws, which is why background is left undisposed at
-            ' the end.
+            ' System brush: disposing it throws, which is why only the other branches dispose
+            ' background.
             background = SystemBrushes.Control
 
             g.FillRectangle(background, rect)

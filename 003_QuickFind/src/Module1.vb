@@ -89,6 +89,11 @@ Public Module Module1
         Dim Location As Integer
     End Structure
 
+    ''' <summary>
+    ''' Bytes of one StructureItem record in the cache file, room for a Tag of a full-length path.
+    ''' </summary>
+    Public Const CacheRecordLength As Integer = 1024
+
     Public Structure _SortOrder
         Dim Index As Integer
         Dim SortBy As Sort_By
@@ -101,7 +106,7 @@ Public Module Module1
     Public IconFolder As String = Application.StartupPath & "\Icons"
     Public frmMainReady As Boolean = False
 
-    Public Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Long) As Integer
+    Public Declare Function GetAsyncKeyState Lib "user32" (ByVal vKey As Integer) As Integer
 
     ''' <summary>
     ''' The shortcut that the "desktop shortcut" option makes sits on the current user's desktop and
@@ -486,5 +491,6 @@ Public Module Module1
         gp.Dispose()
         WhiteBrush.Dispose()
         myBrushGrBr.Dispose()
+        LinGrBr1.Dispose()
     End Sub
 End Module

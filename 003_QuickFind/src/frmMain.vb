@@ -67,7 +67,7 @@ Partial Public Class frmMain
             ' area, for example right 1920 and width 250 give left 1670. Stored frmMainLeft and
             ' frmMainTop override it.
             Dim navl As Integer = Screen.PrimaryScreen.WorkingArea.Right - navw
-            Dim navt As Integer = Screen.PrimaryScreen.WorkingArea.Height - navh
+            Dim navt As Integer = Screen.PrimaryScreen.WorkingArea.Bottom - navh
             'laden
             navl = CInt(XML.GetXMLVal("Settings", "frmMainLeft", CStr(navl)))
             navt = CInt(XML.GetXMLVal("Settings", "frmMainTop", CStr(navt)))
@@ -805,9 +805,10 @@ Partial Public Class frmMain
                     m = MsgBox(GetLngStringByName("Msg_03") & vbNewLine & GetLngStringByName("MsgQ_02"), MsgBoxStyle.Question Or MsgBoxStyle.YesNo)
                     If m = MsgBoxResult.No Then Exit Sub
                 End If
-                ' The dialog starts at the old target. FilterIndex counts from 1, so 2 selects the
-                ' all-files filter.
-                fd.InitialDirectory = CType(GetTarget(CStr(SelectedItem.Tag)), String)
+                ' The dialog starts in the old target's folder. FilterIndex counts from 1, so 2
+                ' selects the all-files filter.
+                Dim OldTarget As String = CType(GetTarget(CStr(SelectedItem.Tag)), String)
+                If OldTarget <> "" Then fd.InitialDirectory = IO.Path.GetDirectoryName(OldTarget)
                 fd.Title = GetLngStringByName("DlgTitle_01")
                 fd.Filter = GetLngStringByName("String_App") & " (*.exe)|*.exe|" & GetLngStringByName("String_AllFiles") & " (*.*)|*.*"
                 fd.FilterIndex = 2
@@ -1183,7 +1184,7 @@ Partial Public Class frmMain
     Private Sub LV_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles LV.KeyDown
         Select Case e.KeyCode
             Case Keys.Up
-                If LV.Items.Item(0).Selected = True Then
+                If LV.Items.Count > 0 AndAlso LV.Items.Item(0).Selected = True Then
                     Tb1.Focus() : Tb1.SelectAll()
                 End If
             Case Keys.Delete
@@ -1280,8 +1281,8 @@ Partial Public Class frmMain
 
     ''' <summary>
     ''' Filters by display name, ignoring case, through Like, so *, ?, # and [ typed into the search
-    ''' box act as pattern characters. Empty text shows the whole list. In dead-link mode the search
-    ''' is replaced by the dead-link scan.
+    ''' box act as pattern characters; an unclosed [ matches nothing. Empty text shows the whole
+    ''' list. In dead-link mode the search is replaced by the dead-link scan.
     ''' </summary>
     Public Sub FindLinks(ByVal text As String, Optional ByVal SmartSort As Boolean = True)
         Dim tmpItems As New ArrayList
@@ -1309,13 +1310,16 @@ Partial Public Class frmMain
         SearchWord = text.ToLower()
         If text <> "" Then
             SearchWord = "*" & SearchWord & "*"
-            For i As Integer = 0 To ModLinks.ListViewItems.Count - 1
-                Item = CType(ModLinks.ListViewItems(i), ListViewItemEx)
-                ItemText = Item.Text.ToLower
-                If (ItemText Like SearchWord) Then
-                    tmpItems.Add(Item)
-                End If
-            Next
+            Try
+                For i As Integer = 0 To ModLinks.ListViewItems.Count - 1
+                    Item = CType(ModLinks.ListViewItems(i), ListViewItemEx)
+                    ItemText = Item.Text.ToLower
+                    If (ItemText Like SearchWord) Then
+                        tmpItems.Add(Item)
+                    End If
+                Next
+            Catch ex As ArgumentException
+            End Try
             ' Smart sort builds one key string per match; Array.Sort then orders the matched items
             ' by those keys. Replace and InStr with CompareMethod.Text ignore case.
             If SmartSort = True Then
@@ -1376,8 +1380,10 @@ Partial Public Class frmMain
         End Try
     End Sub
     Private Sub Tb1_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Tb1.TextChanged
+        ' While Lbl_HideLV covers the list, an update rebuilds it: its last step searches for the
+        ' text typed meanwhile.
         If FindOld = True Then
-        Else
+        ElseIf Controls.GetChildIndex(Lbl_HideLV) > Controls.GetChildIndex(LV) Then
             FindLinks(Tb1.Text)
         End If
     End Sub
@@ -1644,7 +1650,11 @@ Partial Public Class frmMain
         ModLinks.EnColorTXT = EnColor_txt
         ModLinks.EnColorHLP = EnColor_hlp
         ModLinks.EnColorPDF = EnColor_pdf
-        Invoke(New MethodInvoker(Sub() Lbl_HideLV.BringToFront()))
+        ' The list is emptied while it is rebuilt, so this thread changes no item on screen.
+        Invoke(New MethodInvoker(Sub()
+                                     Lbl_HideLV.BringToFront()
+                                     LV.Items.Clear()
+                                 End Sub))
 
         ' Two modes share this method. With FirstUpdate the cache file is read from scratch into
         ' AllItems, and entries whose file no longer exists are dropped. Otherwise the items
@@ -1658,7 +1668,7 @@ Partial Public Class frmMain
             If FileExistsCacheFile = True Then
                 ' File number 1 is also used by SaveCache, so the two must never have the file
                 ' open at the same time.
-                FileOpen(1, CacheFilePath, OpenMode.Random, OpenAccess.Default, OpenShare.Default)
+                FileOpen(1, CacheFilePath, OpenMode.Random, OpenAccess.Default, OpenShare.Default, CacheRecordLength)
                 While Not EOF(1) ' Schleife bis zum Dateiende
                     Try
                         ' A read error ends the loop. The records read so far are kept and the
@@ -1880,7 +1890,7 @@ Partial Public Class frmMain
             FileOpen(1, CacheFilePath, OpenMode.Output, OpenAccess.Write)
             Print(1, "")
             FileClose(1) ' Dateizugriff beenden.
-            FileOpen(1, CacheFilePath, OpenMode.Random)
+            FileOpen(1, CacheFilePath, OpenMode.Random, , , CacheRecordLength)
             For Index As Integer = 0 To AllItems.Count - 1
                 Dim S As ListViewItemEx
                 Dim Item As StructureItem
@@ -1898,6 +1908,7 @@ Partial Public Class frmMain
             SetAttr(CacheFilePath, FileAttribute.Hidden)
             DateOfLastUpdate = Date.Now
         Catch ex As Exception
+            FileClose(1)
             ShowErrMsg(ex)
         End Try
     End Sub
@@ -2396,10 +2407,10 @@ Partial Public Class frmMain
         Dim fsw As FileSystemWatcherEx
         Dim ChangedItem As String
         fsw = CType(sender, FileSystemWatcherEx)
-        ChangedItem = e.FullPath
+        ChangedItem = Path.GetFileName(e.FullPath)
         AFSW = fsw
 
-        'Only allow Directories, *.lnk and *.url
+        'Only allow Directories, *.lnk and *.url (judged by the name alone, not its folders)
         If ChangedItem Like "*.*" AndAlso Not (ChangedItem Like "*.lnk" Or ChangedItem Like "*.url") Then
             mut2.ReleaseMutex()
             Exit Sub
@@ -2422,20 +2433,21 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Waits up to 1000 ms for a Changed event on the last watcher. On a timeout the result's
     ''' ChangeType is not Changed, so the view folders are scanned again and the thread suspends
-    ''' itself. After each resume the call at the end starts the next wait.
+    ''' itself. After each resume the loop starts the next wait.
     ''' </summary>
     Public Sub Thread_WaitUntilREADY()
-        mut.WaitOne()
-        AFSW.EnableRaisingEvents = True
-        TR_Running = True
-        If AFSW.WaitForChanged(WatcherChangeTypes.Changed, 1000).ChangeType <> WatcherChangeTypes.Changed Then
-            FSW_AddCreatedDirectory(AFSW.Path)
-            ListBox1.Items.Add(Date.Now.Second & ":" & Date.Now.Millisecond & ": ABGEBROCHEN! " & TR.ThreadState.ToString)
-            TR_Running = False
-            mut.ReleaseMutex()
-            TR.Suspend()
-        End If
-        Thread_WaitUntilREADY()
+        Do
+            mut.WaitOne()
+            AFSW.EnableRaisingEvents = True
+            TR_Running = True
+            If AFSW.WaitForChanged(WatcherChangeTypes.Changed, 1000).ChangeType <> WatcherChangeTypes.Changed Then
+                FSW_AddCreatedDirectory(AFSW.Path)
+                ListBox1.Items.Add(Date.Now.Second & ":" & Date.Now.Millisecond & ": ABGEBROCHEN! " & TR.ThreadState.ToString)
+                TR_Running = False
+                mut.ReleaseMutex()
+                TR.Suspend()
+            End If
+        Loop
     End Sub
     ''' <summary>
     ''' Drops items whose files are gone, scans the view's folders again, then sorts and filters the

@@ -70,10 +70,9 @@ Public Class frmProp
         Call SetControlEvents(Me)
         Res.Dispose()
 
-        ' Runs after the handlers are attached; GetOptions sets the flag so the CheckedChanged
-        ' handler skips the loaded values.
-        Dim GetOptionsThread As New Thread(AddressOf GetOptions)
-        GetOptionsThread.Start()
+        ' Runs after the handlers are attached, on the dialog's own thread, as it sets the boxes;
+        ' GetOptions sets the flag so the CheckedChanged handler skips the loaded values.
+        GetOptions()
 
     End Sub
 
@@ -105,15 +104,19 @@ Public Class frmProp
         If FileExists(QuickFindShortCut) Then chScut.Checked = True
 
         Try
-            If Not Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run") Is Nothing Then
-                ' Autorun only counts as on when the value equals exactly the string written when
-                ' it is turned on: the executable path plus " /s".
-                If Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run").GetValue(Application.ProductName, "") = Application.ExecutablePath + " /s" Then chAutoRun.Checked = True
-            End If
-            If Not Registry.ClassesRoot.OpenSubKey("lnkfile\shell\FindTarget\command") Is Nothing Then
-                ' The context-menu entry counts as on when its command default value is not empty.
-                If Registry.ClassesRoot.OpenSubKey("lnkfile\shell\FindTarget\command").GetValue("", "") <> "" Then chShell.Checked = True
-            End If
+            Using RunKey As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run")
+                If Not RunKey Is Nothing Then
+                    ' Autorun only counts as on when the value equals exactly the string written when
+                    ' it is turned on: the quoted executable path plus " /s".
+                    If RunKey.GetValue(Application.ProductName, "") = """" & Application.ExecutablePath & """ /s" Then chAutoRun.Checked = True
+                End If
+            End Using
+            Using CommandKey As RegistryKey = Registry.ClassesRoot.OpenSubKey("lnkfile\shell\FindTarget\command")
+                If Not CommandKey Is Nothing Then
+                    ' The context-menu entry counts as on when its command default value is not empty.
+                    If CommandKey.GetValue("", "") <> "" Then chShell.Checked = True
+                End If
+            End Using
         Catch ex As Exception
         End Try
 
@@ -168,7 +171,7 @@ Public Class frmProp
             Case "chAutoRun"
                 Try
                     If chAutoRun.Checked = True Then
-                        Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run").SetValue(Application.ProductName, Application.ExecutablePath + " /s")
+                        Registry.LocalMachine.CreateSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run").SetValue(Application.ProductName, """" & Application.ExecutablePath & """ /s")
                     Else
                         Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True).DeleteValue("QuickFind", False)
                     End If
@@ -205,8 +208,8 @@ Public Class frmProp
                 Try
                     If chShell.Checked = True Then
                         Registry.ClassesRoot.CreateSubKey("lnkfile\shell\FindTarget").SetValue("", GetLngStringByName("String_FindTarget"))
-                        ' "%1" passes the clicked .lnk path to LNKShellEx.exe.
-                        Registry.ClassesRoot.CreateSubKey("lnkfile\shell\FindTarget\command").SetValue("", Application.StartupPath & "\LNKShellEx.exe %1")
+                        ' "%1" passes the clicked .lnk path to LNKShellEx.exe; both are quoted, as either may hold a blank.
+                        Registry.ClassesRoot.CreateSubKey("lnkfile\shell\FindTarget\command").SetValue("", """" & Application.StartupPath & "\LNKShellEx.exe"" ""%1""")
                     Else
                         ' Removes the verb key together with its command subkey.
                         Registry.ClassesRoot.DeleteSubKeyTree("lnkfile\shell\FindTarget")
@@ -560,10 +563,16 @@ Public Class frmProp
         ' Centres 16-pixel-high content, for example a 32-pixel label gives 8.
         Dim TextY As Integer = CInt(Label1.ClientRectangle.Height / 2 - 8)
 
-        e.Graphics.DrawLine(New Pen(Color.FromArgb(150, 150, 150)), 0, Label1.ClientRectangle.Height - 1, Label1.ClientRectangle.Width, Label1.ClientRectangle.Height - 1)
+        Dim RulePen As New Pen(Color.FromArgb(150, 150, 150))
+        e.Graphics.DrawLine(RulePen, 0, Label1.ClientRectangle.Height - 1, Label1.ClientRectangle.Width, Label1.ClientRectangle.Height - 1)
 
         e.Graphics.DrawImage(frmMain.DefInstance.ImageList1.Images(0), 12, TextY)
         e.Graphics.DrawString(Me.cTab2.SelectedTab.Text, TextFont, TextColor, 35, TextY)
+
+        RulePen.Dispose()
+        TextFont.Dispose()
+        TextColor.Dispose()
+        GradientBrush.Dispose()
 
     End Sub
 End Class

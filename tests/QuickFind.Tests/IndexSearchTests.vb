@@ -22,9 +22,15 @@ Public Class IndexSearchTests
     <Fact>
     Public Sub CacheIsWrittenAndReadBackOnTheNextStart()
         Dim F As frmMain = Fresh("Notes.lnk=txt", "Tool.lnk=exe")
+        ' A link whose path is longer than a 128-byte record is kept as well.
+        Dim LongName As String = "A shortcut whose name is long enough to fill more than a short record"
+        MakeLink(Path.Combine(Desktop, LongName & ".lnk=txt"))
+        Assert.True(Eventually(Function() ItemNames(F).StartsWith(LongName)))
+        WaitWatchers(F)
+        Assert.Empty(Dialogs(Sub() F.SaveCache(), "OK"))
         Dim Records As New List(Of StructureItem)
         Dim Rec As StructureItem
-        FileOpen(1, GetCacheFile(), OpenMode.Random)
+        FileOpen(1, GetCacheFile(), OpenMode.Random, , , CacheRecordLength)
         Do Until EOF(1)
             FileGet(1, Rec)
             Records.Add(Rec)
@@ -34,7 +40,7 @@ Public Class IndexSearchTests
         Rec.ColorIndex = 5
         FilePut(1, Rec, 1)
         FileClose(1)
-        Assert.Equal(Desktop & "/Notes.lnk 3 " & Desktop & "/Tool.lnk 1", String.Join(" ", Records.OrderBy(Function(R) R.Tag).Select(Function(R) R.Tag & " " & R.ColorIndex)))
+        Assert.Equal(Desktop & "/" & LongName & ".lnk 3 " & Desktop & "/Notes.lnk 3 " & Desktop & "/Tool.lnk 1", String.Join(" ", Records.OrderBy(Function(R) R.Tag).Select(Function(R) R.Tag & " " & R.ColorIndex)))
 
         OnUI(Sub()
                  FirstUpdate = True
@@ -53,9 +59,20 @@ Public Class IndexSearchTests
         MakeLink(Path.Combine(Desktop, "Manual.lnk=pdf"))
         ' Mono's watchers may still report a change: F5 is refused while a live update runs.
         WaitWatchers(F)
+        ' Once the update shows its status, the list it rebuilds is empty and stays so while a search
+        ' is typed; the update makes that search when it ends.
+        Dim EmptyWhileTyping As Boolean
+        Dim Typing As EventHandler = Sub()
+                                         If F.stsLabel.Text <> GetLngStringByName("String_Updating") Then Exit Sub
+                                         F.Tb1.Text = "l"
+                                         EmptyWhileTyping = F.LV.Items.Count = 0
+                                     End Sub
+        AddHandler F.stsLabel.TextChanged, Typing
         OnUI(Sub() CType(F.Menu.MenuItems(1).MenuItems(6), MenuItem).PerformClick())
         WaitLoaded(F)
-        OnUI(Sub() Assert.Equal("Manual, Notes", ItemNames(F)))
+        RemoveHandler F.stsLabel.TextChanged, Typing
+        Assert.True(EmptyWhileTyping)
+        OnUI(Sub() Assert.Equal("Manual", ItemNames(F)))
     End Sub
 
     <Fact>
@@ -65,6 +82,9 @@ Public Class IndexSearchTests
                  F.Tb1.Text = "O"
                  Assert.Equal("Notes, Tool", ItemNames(F))
                  Assert.Equal("2 items", F.stsLabel.Text)
+                 ' An unclosed [ is no pattern yet: nothing matches, and typing goes on.
+                 F.Tb1.Text = "["
+                 Assert.Equal("", ItemNames(F))
              End Sub)
     End Sub
 
@@ -94,6 +114,10 @@ Public Class IndexSearchTests
                  Assert.Equal("A", Selected())
                  Raise(F.Tb1, "OnKeyDown", New KeyEventArgs(Keys.End))
                  Assert.Equal("C", Selected())
+                 ' Up in a list that a search left empty does nothing.
+                 F.Tb1.Text = "zzz"
+                 Raise(F.LV, "OnKeyDown", New KeyEventArgs(Keys.Up))
+                 Assert.Equal(0, F.LV.Items.Count)
              End Sub)
     End Sub
 

@@ -20,6 +20,9 @@ Public Class LnkShellExTests
         File.Delete(ExplorerLog)
         RunLnkShellEx(MakeLink(Path.Combine(Root, "Shell.lnk=txt")))
         Assert.Equal({Targets}, LogLines(ExplorerLog, 1))
+        ' The path comes in quotes, as the registered command's "%1" passes it.
+        RunLnkShellEx("""" & MakeLink(Path.Combine(Root, "My Shell.lnk=txt")) & """")
+        Assert.Equal({Targets}, LogLines(ExplorerLog, 1))
         RunLnkShellEx(MakeLink(Path.Combine(Root, "Shell.url=http://www.example.com/")))
         RunLnkShellEx(Path.Combine(Root, "Missing.lnk"))
         Threading.Thread.Sleep(1000)

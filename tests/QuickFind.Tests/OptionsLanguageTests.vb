@@ -10,17 +10,12 @@ Public Class OptionsLanguageTests
     Inherits ProgramTest
 
     ''' <summary>
-    ''' Opens File > Options (F12) and runs Work on the dialog once its options are loaded.
+    ''' Opens File > Options (F12) and runs Work on the dialog, whose options are loaded as it shows.
     ''' </summary>
     Private Sub Options(ByVal F As frmMain, ByVal Work As Action(Of Form))
         Dialogs(Sub() F.Menu.MenuItems(0).MenuItems(0).PerformClick(),
                 Sub(Dlg, Count)
                     If Count > 1 Then Exit Sub
-                    ' GetOptions loads the boxes on a thread of its own; the colour captions come last.
-                    Do Until Control(Of CheckBox)(Dlg, "Ccol2").Text.EndsWith("*.html)")
-                        Application.DoEvents()
-                    Loop
-                    Threading.Thread.Sleep(200)
                     Work(Dlg)
                     Reply(Dlg, "Close")
                 End Sub)
@@ -43,7 +38,8 @@ Public Class OptionsLanguageTests
         Assert.Equal("True False False False", String.Join(" ", {"StartMinimized", "TopMost", "AutoMin", "ShowToolTip"}.Select(AddressOf Setting)))
         Assert.Equal(Application.ExecutablePath, GetTarget(Shortcut))
         Using Run As RegistryKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\Run", True)
-            Assert.Equal(Application.ExecutablePath & " /s", Run.GetValue("QuickFind"))
+            ' Quoted, so that a blank in the folder does not split the command.
+            Assert.Equal("""" & Application.ExecutablePath & """ /s", Run.GetValue("QuickFind"))
         End Using
         ' Turned off again, the shortcut and the Run value go.
         Options(F, Sub(Dlg)
@@ -87,7 +83,7 @@ Public Class OptionsLanguageTests
                        Control(Of Button)(Dlg, "Button2").PerformClick()
                    End Sub)
         Using Command As RegistryKey = Registry.ClassesRoot.OpenSubKey("lnkfile\shell\FindTarget\command")
-            Assert.Equal(Application.StartupPath & "\LNKShellEx.exe %1", Command.GetValue(""))
+            Assert.Equal("""" & Application.StartupPath & "\LNKShellEx.exe"" ""%1""", Command.GetValue(""))
         End Using
         Registry.ClassesRoot.DeleteSubKeyTree("lnkfile\shell\FindTarget")
         Assert.Equal("True 0.6 True 17+18+75", String.Join(" ", {"AllowOpacity", "Opacity", "AllowGlobalHotkey", "GlobalHotkey"}.Select(AddressOf Setting)))
