@@ -2,7 +2,6 @@ Option Explicit On
 
 Imports QuickFind.ModLinks
 Imports Microsoft.Win32
-Imports System.Threading
 Imports System.ComponentModel
 Imports IWshRuntimeLibrary
 
