@@ -1,10 +1,5 @@
 Imports System.IO
-Imports System.Runtime.InteropServices
 Imports Microsoft.Win32
-Imports System.Drawing.Printing
-Imports System.Data.SqlClient
-Imports System.Security.Cryptography
-
 
 Public Module modMain
 

@@ -1,7 +1,6 @@
 #Region " Imports "
 
 Imports QuickFind.Module1
-Imports qLib
 Imports System.IO
 Imports IWshRuntimeLibrary
 Imports System.Threading

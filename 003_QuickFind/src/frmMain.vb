@@ -1,5 +1,4 @@
 Imports QuickFind_DLL
-Imports QuickFind_DLL.ErrMod
 Imports QuickFind_DLL.clsAPI
 Imports System.IO
 Imports System.Threading
