@@ -201,7 +201,7 @@ Public Module ModLinks
     ''' Recursive scan for .lnk and .url files. A folder that cannot be listed is skipped with
     ''' its subfolders, and so is a Path that is Nothing or empty.
     ''' </summary>
-    Public Function GetAllLinks(ByVal Path As String, ByVal Location As Module1.Search_In, Optional ByVal Update As Boolean = False)
+    Public Sub GetAllLinks(ByVal Path As String, ByVal Location As Module1.Search_In, Optional ByVal Update As Boolean = False)
 
         Dim Folders() As String
         Dim Files() As String
@@ -210,7 +210,7 @@ Public Module ModLinks
             Folders = Directory.GetDirectories(Path)
             Files = Directory.GetFiles(Path)
         Catch ex As Exception
-            Exit Function
+            Exit Sub
         End Try
 
         For Each FileF As String In Files
@@ -268,7 +268,7 @@ Public Module ModLinks
             GetAllLinks(Path, Location)
         Next
 
-    End Function
+    End Sub
 
 #End Region
 

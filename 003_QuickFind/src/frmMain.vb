@@ -2173,7 +2173,7 @@ Partial Public Class frmMain
     ''' its own Popup handler, so it fills on its own first open. Files with the System attribute
     ''' are left out.
     ''' </summary>
-    Public Function AddFavsToMenu(ByVal path As String, ByVal m As MenuItem) As Object
+    Public Sub AddFavsToMenu(ByVal path As String, ByVal m As MenuItem)
         Dim Subdirectories() As String
         Subdirectories = Directory.GetDirectories(path)
         Dim Attributes As FileAttribute
@@ -2221,7 +2221,7 @@ Partial Public Class frmMain
             Next
             GC.Collect()
         End If
-    End Function
+    End Sub
     Public Sub mnu_Eventhandler_Favs_OnPopup2(ByVal sender As Object, ByVal e As EventArgs)
         Dim M As MenuItemEx = CType(sender, MenuItemEx)
 
