@@ -143,14 +143,14 @@ Public Module Module1
     ''' .url the shell returns a URL shortcut, and its TargetPath is the address.
     ''' </summary>
     Public Function GetURL(ByVal Path As String)
-        Dim shellObject2 As New WshShell
-        iURL = shellObject2.CreateShortcut(Path)
+        Dim shellObject As New WshShell
+        iURL = shellObject.CreateShortcut(Path)
         Return iURL.TargetPath
     End Function
 
     Public Function GetTarget(ByVal Path As String)
-        Dim shellObject1 As New WshShell
-        sCut = shellObject1.CreateShortcut(Path)
+        Dim shellObject As New WshShell
+        sCut = shellObject.CreateShortcut(Path)
         Return sCut.TargetPath
     End Function
 
@@ -221,15 +221,15 @@ Public Module Module1
         Dim Clr As Color
         Select Case FileExtensionIndex
             Case _ItemColor.EXE
-                Clr = Color.FromArgb(CInt(GetXMLVal("Settings", "HighlightColor" & _ItemColor.EXE, CInt(-2235393))))
+                Clr = Color.FromArgb(CInt(GetXMLVal("Settings", "HighlightColor" & _ItemColor.EXE, -2235393)))
             Case _ItemColor.URL
-                Clr = Color.FromArgb(CInt(GetXMLVal("Settings", "HighlightColor" & _ItemColor.URL, CInt(-6966))))
+                Clr = Color.FromArgb(CInt(GetXMLVal("Settings", "HighlightColor" & _ItemColor.URL, -6966)))
             Case _ItemColor.TXT
-                Clr = Color.FromArgb(CInt(GetXMLVal("Settings", "HighlightColor" & _ItemColor.TXT, CInt(-4063264))))
+                Clr = Color.FromArgb(CInt(GetXMLVal("Settings", "HighlightColor" & _ItemColor.TXT, -4063264)))
             Case _ItemColor.HLP
-                Clr = Color.FromArgb(CInt(GetXMLVal("Settings", "HighlightColor" & _ItemColor.HLP, CInt(-52))))
+                Clr = Color.FromArgb(CInt(GetXMLVal("Settings", "HighlightColor" & _ItemColor.HLP, -52)))
             Case _ItemColor.PDF
-                Clr = Color.FromArgb(CInt(GetXMLVal("Settings", "HighlightColor" & _ItemColor.PDF, CInt(-13108))))
+                Clr = Color.FromArgb(CInt(GetXMLVal("Settings", "HighlightColor" & _ItemColor.PDF, -13108)))
         End Select
         Return Clr
     End Function
@@ -266,10 +266,8 @@ Public Module Module1
     ''' </summary>
     Public Function TargetExists(ByVal Path As String) As Boolean
         Dim FileDirectory As String = CStr(GetTarget(Path))
-        Dim Result As Boolean = False
         Dim SearchIndex As Integer = Array.IndexOf(Directory.GetLogicalDrives, FileDirectory)
-        Result = DirectoryExists(FileDirectory) Or FileExists(FileDirectory) Or SearchIndex <> -1 Or FileDirectory = ""
-        Return Result
+        Return DirectoryExists(FileDirectory) Or FileExists(FileDirectory) Or SearchIndex <> -1 Or FileDirectory = ""
     End Function
 
     ''' <summary>
@@ -281,7 +279,7 @@ Public Module Module1
     Public Function GetResourceSet() As ResourceSet
         Dim lng As String = GetXMLVal("Settings", "Language", 0)
         Dim CultureName As String
-        Dim ResMan As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(Application.ExecutablePath)
+        Dim ResAssembly As System.Reflection.Assembly = System.Reflection.Assembly.LoadFrom(Application.ExecutablePath)
         Select Case lng
             Case 0
                 Select Case GetSysCulture_Index()
@@ -305,18 +303,18 @@ Public Module Module1
 
         Dim uICulture As New System.Globalization.CultureInfo(CultureName)
         Dim rName As String
-        Dim arr() As String = ResMan.GetManifestResourceNames
+        Dim arr() As String = ResAssembly.GetManifestResourceNames
         Select Case CultureName
             Case "en"
                 Dim idx As Integer = Array.IndexOf(arr, "QuickFind.en.resources")
                 rName = arr(idx)
             Case "de"
-                ResMan = ResMan.GetSatelliteAssembly(uICulture)
-                rName = ResMan.GetManifestResourceNames(0)
+                ResAssembly = ResAssembly.GetSatelliteAssembly(uICulture)
+                rName = ResAssembly.GetManifestResourceNames(0)
         End Select
-        If rName = "" Then rName = ResMan.GetManifestResourceNames(0)
+        If rName = "" Then rName = ResAssembly.GetManifestResourceNames(0)
 
-        Dim resStream As Stream = ResMan.GetManifestResourceStream(rName)
+        Dim resStream As Stream = ResAssembly.GetManifestResourceStream(rName)
         Dim resReader As New Resources.ResourceReader(resStream)
         Dim rSet As New ResourceSet(resReader)
         Return rSet
@@ -327,10 +325,8 @@ Public Module Module1
     ''' missing key returns Nothing.
     ''' </summary>
     Public Function GetLngStringByName(ByVal Key As String) As String
-        Dim sTmp As String
         Dim rSet As ResourceSet = GetResourceSet()
-        sTmp = rSet.GetString(Key)
-        GetLngStringByName = sTmp
+        GetLngStringByName = rSet.GetString(Key)
         rSet.Dispose()
     End Function
 
@@ -356,12 +352,12 @@ Public Module Module1
     ''' </summary>
     Public Sub ColorListViewItems(ByVal EnableColors As Boolean)
         Dim i As Integer = 0
-        Dim Default_RGB_BackColor As Boolean = True
-        Dim EXE_Clr As Boolean = GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.EXE, Default_RGB_BackColor)
-        Dim URL_Clr As Boolean = GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.URL, Default_RGB_BackColor)
-        Dim TXT_Clr As Boolean = GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.TXT, Default_RGB_BackColor)
-        Dim HLP_Clr As Boolean = GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.HLP, Default_RGB_BackColor)
-        Dim PDF_Clr As Boolean = GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.PDF, Default_RGB_BackColor)
+        Dim EnableByDefault As Boolean = True
+        Dim EXE_Clr As Boolean = GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.EXE, EnableByDefault)
+        Dim URL_Clr As Boolean = GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.URL, EnableByDefault)
+        Dim TXT_Clr As Boolean = GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.TXT, EnableByDefault)
+        Dim HLP_Clr As Boolean = GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.HLP, EnableByDefault)
+        Dim PDF_Clr As Boolean = GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.PDF, EnableByDefault)
 
         Dim EXE As Color = GetItemColor(_ItemColor.EXE)
         Dim URL As Color = GetItemColor(_ItemColor.URL)
@@ -431,8 +427,8 @@ Public Module Module1
         Try
             ' Language 1 is English and 2 German, as the Language menu saves it; without one the
             ' system's culture (0 English, 1 German) decides.
-            Dim tmp As String = GetXMLVal("Settings", "Language", GetSysCulture_Index() + 1)
-            Select Case tmp
+            Dim Language As String = GetXMLVal("Settings", "Language", GetSysCulture_Index() + 1)
+            Select Case Language
                 Case 2 : p = p & "\de\ReadMe.txt"
                 Case 1 : p = p & "\ReadMe.txt"
             End Select
