@@ -55,34 +55,33 @@ Module XML
     ''' before appending.
     ''' </summary>
     Public Sub XML_SaveRecentFile(ByVal NewLink As String)
-        Dim xmlDoc1 As New XmlDocument
-        Dim xElemNode As XmlElement = xmlDoc1.CreateElement("File")
+        Dim xmlDoc As New XmlDocument
+        Dim xElemNode As XmlElement = xmlDoc.CreateElement("File")
         Dim Key As String = "Recently_Opened_Links"
-        If LoadSettingsXML(xmlDoc1) = False Then Exit Sub
+        If LoadSettingsXML(xmlDoc) = False Then Exit Sub
 
-        Dim nodRecentEntryCount As XmlNode = xmlDoc1.DocumentElement.Item(Key)
-        If nodRecentEntryCount Is Nothing Then
-            nodRecentEntryCount = xmlDoc1.DocumentElement.AppendChild(xmlDoc1.CreateElement(Key))
+        Dim nodRecentLinks As XmlNode = xmlDoc.DocumentElement.Item(Key)
+        If nodRecentLinks Is Nothing Then
+            nodRecentLinks = xmlDoc.DocumentElement.AppendChild(xmlDoc.CreateElement(Key))
         End If
 
-        Dim iLastItemNumber As Integer = nodRecentEntryCount.ChildNodes.Count
+        Dim iLastItemNumber As Integer = nodRecentLinks.ChildNodes.Count
         If iLastItemNumber > 0 Then
-            Dim nodRecentEntries As XmlNode = xmlDoc1.DocumentElement.Item(Key)
-            For Each nodRecentEntries In nodRecentEntries.ChildNodes
-                Dim CurrentRecentEntry As String = CStr(nodRecentEntries.Attributes("Name").Value)
+            For Each nodEntry As XmlNode In nodRecentLinks.ChildNodes
+                Dim CurrentRecentEntry As String = nodEntry.Attributes("Name").Value
                 If CurrentRecentEntry = Path.GetFileNameWithoutExtension(NewLink) Then
-                    nodRecentEntryCount.RemoveChild(nodRecentEntries)
+                    nodRecentLinks.RemoveChild(nodEntry)
                     iLastItemNumber -= 1
                     Exit For
                 End If
             Next
         End If
 
-        If iLastItemNumber > 13 Then nodRecentEntryCount.RemoveChild(nodRecentEntryCount.FirstChild)
+        If iLastItemNumber > 13 Then nodRecentLinks.RemoveChild(nodRecentLinks.FirstChild)
         xElemNode.SetAttribute("Name", Path.GetFileNameWithoutExtension(NewLink))
         xElemNode.SetAttribute("Value", NewLink)
-        nodRecentEntryCount.AppendChild(xElemNode)
-        xmlDoc1.Save(XML_File)
+        nodRecentLinks.AppendChild(xElemNode)
+        xmlDoc.Save(XML_File)
     End Sub
 
     ''' <summary>
@@ -90,29 +89,29 @@ Module XML
     ''' (Exit). Separator 4 shows only when there is a recent link.
     ''' </summary>
     Public Sub XML_LoadRecentFiles()
-        Dim xmlDoc1 As New XmlDocument
-        If LoadSettingsXML(xmlDoc1) = False Then Exit Sub
-        Dim nodRecentEntries As XmlNode = xmlDoc1.DocumentElement.Item("Recently_Opened_Links")
-        CM1.MenuItems(4).Visible = nodRecentEntries IsNot Nothing AndAlso nodRecentEntries.HasChildNodes
-        If nodRecentEntries Is Nothing Then Exit Sub
-        For Each nodEntry As XmlNode In nodRecentEntries.ChildNodes
+        Dim xmlDoc As New XmlDocument
+        If LoadSettingsXML(xmlDoc) = False Then Exit Sub
+        Dim nodRecentLinks As XmlNode = xmlDoc.DocumentElement.Item("Recently_Opened_Links")
+        CM1.MenuItems(4).Visible = nodRecentLinks IsNot Nothing AndAlso nodRecentLinks.HasChildNodes
+        If nodRecentLinks Is Nothing Then Exit Sub
+        For Each nodEntry As XmlNode In nodRecentLinks.ChildNodes
             CM1.MenuItems.Add(CM1.MenuItems.Count - 1, New MenuItemEx(nodEntry.Attributes("Name").Value, AddressOf frmMain.DefInstance.RecentMenuEvents, Nothing, nodEntry.Attributes("Value").Value))
         Next
     End Sub
 
     ''' <summary>
-    ''' Removes the whole Key element, not only its children, and returns it detached. Returns
+    ''' Removes the whole Key element and returns it detached. Returns
     ''' Nothing when the file or the element is missing.
     ''' </summary>
-    Public Function RemoveXML_ElementChildren(ByVal Key As String) As XmlNode
-        Dim xmlDoc1 As New XmlDocument
+    Public Function RemoveXML_Element(ByVal Key As String) As XmlNode
+        Dim xmlDoc As New XmlDocument
         If FileExists(XML_File) Then
-            If LoadSettingsXML(xmlDoc1) = True Then
-                Dim nodRecentEntryCount As XmlNode = xmlDoc1.DocumentElement.Item(Key)
-                RemoveXML_ElementChildren = nodRecentEntryCount
-                If Not nodRecentEntryCount Is Nothing Then
-                    xmlDoc1.DocumentElement.RemoveChild(nodRecentEntryCount)
-                    xmlDoc1.Save(XML_File)
+            If LoadSettingsXML(xmlDoc) = True Then
+                Dim nodKey As XmlNode = xmlDoc.DocumentElement.Item(Key)
+                RemoveXML_Element = nodKey
+                If Not nodKey Is Nothing Then
+                    xmlDoc.DocumentElement.RemoveChild(nodKey)
+                    xmlDoc.Save(XML_File)
                 End If
             End If
         End If
@@ -124,10 +123,10 @@ Module XML
     ''' returns DefaultValue.
     ''' </summary>
     Public Function GetXMLVal(ByVal Key As String, ByVal Name As String, ByVal DefaultValue As String) As String
-        Dim xmlDoc3 As New XmlDocument
+        Dim xmlDoc As New XmlDocument
         Dim nodReadKey As XmlNode
-        If LoadSettingsXML(xmlDoc3) = False Then Return DefaultValue
-        nodReadKey = xmlDoc3.SelectSingleNode("QuickFind_Settings/" & Key & "/Element[@Name='" & Name & "']")
+        If LoadSettingsXML(xmlDoc) = False Then Return DefaultValue
+        nodReadKey = xmlDoc.SelectSingleNode("QuickFind_Settings/" & Key & "/Element[@Name='" & Name & "']")
         If nodReadKey Is Nothing Then Return DefaultValue
         Return nodReadKey.Attributes("Value").Value
     End Function
@@ -136,26 +135,26 @@ Module XML
     ''' Creates the group and the Element as needed, and saves the whole file on every call.
     ''' </summary>
     Public Sub SaveXMLVal(ByVal Key As String, ByVal Name As String, ByVal Value As String)
-        Dim xmlDoc2 As New XmlDocument
+        Dim xmlDoc As New XmlDocument
         Dim nodReadKey As XmlNode
         Dim nodMatchKey As XmlNode
         Dim xElemNode As XmlElement
-        If LoadSettingsXML(xmlDoc2) = False Then Exit Sub
-        nodMatchKey = xmlDoc2.SelectSingleNode("QuickFind_Settings/" & Key)
-        If nodMatchKey Is Nothing Then xmlDoc2.DocumentElement.AppendChild(xmlDoc2.CreateElement(Key))
+        If LoadSettingsXML(xmlDoc) = False Then Exit Sub
+        nodMatchKey = xmlDoc.SelectSingleNode("QuickFind_Settings/" & Key)
+        If nodMatchKey Is Nothing Then xmlDoc.DocumentElement.AppendChild(xmlDoc.CreateElement(Key))
 
-        nodReadKey = xmlDoc2.SelectSingleNode("QuickFind_Settings/" & Key & "/Element[@Name='" & Name & "']")
+        nodReadKey = xmlDoc.SelectSingleNode("QuickFind_Settings/" & Key & "/Element[@Name='" & Name & "']")
         If nodReadKey Is Nothing Then
-            xElemNode = xmlDoc2.CreateElement("Element")
+            xElemNode = xmlDoc.CreateElement("Element")
             xElemNode.SetAttribute("Name", Name)
             xElemNode.SetAttribute("Value", Value)
-            nodReadKey = xmlDoc2.DocumentElement.Item(Key)
+            nodReadKey = xmlDoc.DocumentElement.Item(Key)
             nodReadKey.AppendChild(xElemNode)
         Else
             nodReadKey.Attributes("Name").Value = Name
             nodReadKey.Attributes("Value").Value = Value
         End If
-        xmlDoc2.Save(XML_File)
+        xmlDoc.Save(XML_File)
     End Sub
 
 End Module

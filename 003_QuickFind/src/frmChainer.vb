@@ -93,11 +93,11 @@ Public Class frmChainer
         Dim Index As Integer = cboViews.SelectedIndex
         Dim Last As Integer = cboViews.Items.Count - 2
         If Index > Last Then Exit Sub
-        RemoveXML_ElementChildren("CustomView" & Index)
+        RemoveXML_Element("CustomView" & Index)
         For i As Integer = Index + 1 To Last
             Dim Key As String = "CustomView" & i
             SaveView(i - 1, GetXMLVal(Key, "Description", ""), GetXMLVal(Key, "Folders", ""), CBool(GetXMLVal(Key, "Reverse", CStr(False))), CType(CInt(GetXMLVal(Key, "SortBy", "0")), Sort_By), GetXMLVal(Key, "IconFile", ""))
-            RemoveXML_ElementChildren(Key)
+            RemoveXML_Element(Key)
         Next
         Dim Current As Integer = CInt(GetXMLVal("Settings", "LastIndex", CStr(2)))
         If Current > Index OrElse Current = Last Then SaveXMLVal("Settings", "LastIndex", CStr(Math.Max(Current - 1, 0)))
