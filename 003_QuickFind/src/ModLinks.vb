@@ -114,69 +114,69 @@ Public Module ModLinks
             Dim FPath As String
             ' Each entry must convert to an integer; a non-numeric entry throws here, and this
             ' method does not catch it.
-            Dim EnumFolders = CType(CType(FolderArr(x), Integer), Module1.Search_In)
+            Dim Location = CType(CType(FolderArr(x), Integer), Module1.Search_In)
 
             With frmMain.DefInstance
                 Try
 
                 ' Each folder is scanned first; only after that is its watcher pointed at the
                 ' folder and enabled. A folder that does not exist gets no watcher.
-                If EnumFolders = Search_In.Desktop Then
+                If Location = Search_In.Desktop Then
                     FPath = Module1.GetPath(System.Environment.SpecialFolder.DesktopDirectory)
-                    ModLinks.GetAllLinks(FPath, EnumFolders)
+                    ModLinks.GetAllLinks(FPath, Location)
                     .FSW_Desktop.Path = FPath
                     .FSW_Desktop.EnableRaisingEvents = True
                 End If
 
 
-                If EnumFolders = Search_In.Desktop_AU Then
+                If Location = Search_In.Desktop_AU Then
                     FPath = Module1.GetAllUsersPath(AllUsersPath.Desktop)
-                    ModLinks.GetAllLinks(FPath, EnumFolders)
+                    ModLinks.GetAllLinks(FPath, Location)
                     .FSW_Desktop_A.Path = FPath
                     .FSW_Desktop_A.EnableRaisingEvents = True
                 End If
 
-                If EnumFolders = Search_In.Startmenu Then
+                If Location = Search_In.Startmenu Then
                     FPath = Module1.GetPath(System.Environment.SpecialFolder.StartMenu)
-                    ModLinks.GetAllLinks(FPath, EnumFolders)
+                    ModLinks.GetAllLinks(FPath, Location)
                     .FSW_Startmenu.Path = FPath
                     .FSW_Startmenu.EnableRaisingEvents = True
                 End If
 
-                If EnumFolders = Search_In.Startmenu_AU Then
+                If Location = Search_In.Startmenu_AU Then
                     FPath = Module1.GetAllUsersPath(AllUsersPath.Startmenu)
-                    ModLinks.GetAllLinks(FPath, EnumFolders)
+                    ModLinks.GetAllLinks(FPath, Location)
                     .FSW_Startmenu_A.Path = FPath
                     .FSW_Startmenu_A.EnableRaisingEvents = True
                 End If
 
 
-                If EnumFolders = Search_In.QuickLaunch Then
+                If Location = Search_In.QuickLaunch Then
                     FPath = Module1.GetAllUsersPath(AllUsersPath.QuickLaunch)
-                    ModLinks.GetAllLinks(FPath, EnumFolders)
+                    ModLinks.GetAllLinks(FPath, Location)
                     .FSW_QuickLaunch.Path = FPath
                     .FSW_QuickLaunch.EnableRaisingEvents = True
                 End If
 
-                If EnumFolders = Search_In.Favorites Then
+                If Location = Search_In.Favorites Then
                     FPath = Module1.GetPath(System.Environment.SpecialFolder.Favorites)
-                    ModLinks.GetAllLinks(FPath, EnumFolders)
+                    ModLinks.GetAllLinks(FPath, Location)
                     .FSW_Favorites.Path = FPath
                     .FSW_Favorites.EnableRaisingEvents = True
                 End If
 
 
-                If EnumFolders = Search_In.Recent Then
+                If Location = Search_In.Recent Then
                     FPath = Module1.GetPath(System.Environment.SpecialFolder.Recent)
-                    ModLinks.GetAllLinks(FPath, EnumFolders)
+                    ModLinks.GetAllLinks(FPath, Location)
                     .FSW_Recent.Path = FPath
                     .FSW_Recent.EnableRaisingEvents = True
 
                 End If
 
-                If EnumFolders = Search_In.QuickFind_Favorites Then
+                If Location = Search_In.QuickFind_Favorites Then
                     FPath = Module1.GetAllUsersPath(AllUsersPath.QuickFind_Favorites)
-                    ModLinks.GetAllLinks(FPath, EnumFolders)
+                    ModLinks.GetAllLinks(FPath, Location)
                     .FSW_QuickFind_Favorites.Path = FPath
                     .FSW_QuickFind_Favorites.EnableRaisingEvents = True
                 End If
@@ -227,29 +227,23 @@ Public Module ModLinks
                 Dim Extension As String = IO.Path.GetExtension(FileF).ToLower
                 If Extension = ".lnk" Or Extension = ".url" Then
 
-                    ' Kept as found on disk: it matches DupList and is stored that way as the
-                    ' item Tag, and it still opens on a case-sensitive file system.
-                    Dim fPath As String = FileF
-                    Dim i As Integer = DupList.IndexOf(fPath)
-                    If i = -1 Then
-
-                    Else
-                        Continue For
-                    End If
+                    ' The path is kept as found on disk: it matches DupList and is stored that
+                    ' way as the item Tag, and it still opens on a case-sensitive file system.
+                    If DupList.IndexOf(FileF) <> -1 Then Continue For
                     Dim FileName As String = IO.Path.GetFileNameWithoutExtension(FileF)
 
                     '/ prepare item for insert
-                    Dim FDate As Date = System.IO.File.GetCreationTime(fPath)
+                    Dim FDate As Date = System.IO.File.GetCreationTime(FileF)
                     ' The date part is written year first, so comparing these strings orders
                     ' items by day before the time text.
                     Dim DateString As String = Format(FDate, "yyyy.MM.dd ") & FDate.ToLongTimeString
 
-                    Dim LViewItem As New ListViewItemEx(FileName, fPath, 0, Extension)
+                    Dim LViewItem As New ListViewItemEx(FileName, FileF, 0, Extension)
                     LViewItem.sLocation = Location
                     ' Key index follows the Sort_By value used in SortListViewItemsArray: 0 is
                     ' name then path, 1 is folder then name, 2 is date then name.
-                    LViewItem.Sort_ARRAY.Item(0) = FileName & "_" & fPath
-                    LViewItem.Sort_ARRAY.Item(1) = IO.Path.GetDirectoryName(fPath) & "a_" & FileName & " "
+                    LViewItem.Sort_ARRAY.Item(0) = FileName & "_" & FileF
+                    LViewItem.Sort_ARRAY.Item(1) = IO.Path.GetDirectoryName(FileF) & "a_" & FileName & " "
                     LViewItem.Sort_ARRAY.Item(2) = DateString & FileName
 
                     ColorListviewItem(LViewItem)
@@ -257,8 +251,8 @@ Public Module ModLinks
                     ListViewItems.Add(LViewItem)
                     AllItems.Add(LViewItem)
                 End If
-            Catch ex3 As Exception
-                ErrMod.ShowErrMsg(ex3)
+            Catch ex As Exception
+                ErrMod.ShowErrMsg(ex)
             End Try
 
         Next
@@ -277,7 +271,7 @@ Public Module ModLinks
     ''' Array.Sort(keys, items) sorts the items by their string keys, so keys "b", "a" swap the
     ''' two items. Ties have no fixed order.
     ''' </summary>
-    Public Function SortListViewItemsArray(ByVal SortIndex As Sort_By, ByVal SortReserve As Boolean) As Array
+    Public Function SortListViewItemsArray(ByVal SortIndex As Sort_By, ByVal SortReverse As Boolean) As Array
 
         Dim itemsCount As Integer = ListViewItems.Count
         Dim LviItemArray As Array = Array.CreateInstance(GetType(ListViewItemEx), itemsCount)
@@ -288,15 +282,12 @@ Public Module ModLinks
             SortArrCol(x) = item.Sort_ARRAY.Item(SortIndex)
         Next
         Array.Sort(SortArrCol, LviItemArray)
-        If SortReserve Then
+        If SortReverse Then
             Array.Reverse(LviItemArray)
         End If
         ' ListViewItems is emptied, so the caller must add the returned items back.
         ListViewItems.Clear()
-        Dim SortedArray As Array = LviItemArray
-        SortArrCol = Nothing
-        LviItemArray = Nothing
-        Return SortedArray
+        Return LviItemArray
     End Function
 
 #End Region
@@ -395,10 +386,10 @@ Public Module ModLinks
     ''' </summary>
     Public Sub SaveCurrentView()
 
-        Dim CurNumb As Integer = CType(XML.GetXMLVal("Settings", "LastIndex", CType(2, String)), Integer)
-        XML.SaveXMLVal("CustomView" & CType(CurNumb, String), _
+        Dim LastIndex As Integer = CType(XML.GetXMLVal("Settings", "LastIndex", CType(2, String)), Integer)
+        XML.SaveXMLVal("CustomView" & LastIndex, _
         "Reverse", CType(CurrentView.Reverse, String))
-        XML.SaveXMLVal("CustomView" & CType(CurNumb, String), _
+        XML.SaveXMLVal("CustomView" & LastIndex, _
         "SortBy", CType(CurrentView.SortBy, String))
 
     End Sub
@@ -408,22 +399,22 @@ Public Module ModLinks
     ''' Missing values fall back to these defaults; Folders goes on to Proc_GetAllLinks as its
     ''' list of Search_In numbers.
     ''' </summary>
-    Public Sub GetCurrentViewByIndex(ByVal z As Integer)
+    Public Sub GetCurrentViewByIndex(ByVal Index As Integer)
 
-        CurrentView.Index = CType(XML.GetXMLVal("CustomView" & CType(z, String), _
+        CurrentView.Index = CType(XML.GetXMLVal("CustomView" & Index, _
         "Index", CType(2, String)), Integer)
 
-        CurrentView.Desc = XML.GetXMLVal("CustomView" & CType(z, String), _
+        CurrentView.Desc = XML.GetXMLVal("CustomView" & Index, _
         "Description", "Desktop & Startmenu")
 
-        CurrentView.Folders = XML.GetXMLVal("CustomView" & CType(z, String), _
+        CurrentView.Folders = XML.GetXMLVal("CustomView" & Index, _
         "Folders", "0;1;2;3")
 
         CurrentView.Reverse = CType( _
-        XML.GetXMLVal("CustomView" & CType(z, String), _
+        XML.GetXMLVal("CustomView" & Index, _
         "Reverse", CType(False, String)), Boolean)
 
-        CurrentView.SortBy = CType(XML.GetXMLVal("CustomView" & CType(z, String), _
+        CurrentView.SortBy = CType(XML.GetXMLVal("CustomView" & Index, _
         "SortBy", CType(1, String)), Integer)
 
     End Sub
