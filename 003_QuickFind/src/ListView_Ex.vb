@@ -66,7 +66,7 @@ Public Class ListViewItemEx
         Me.Extension = Extension
     End Sub
 
-    Property sLocation() As Module1.Search_In
+    Property Location() As Module1.Search_In
         Get
             Return LocVal
         End Get

@@ -239,7 +239,7 @@ Public Module ModLinks
                     Dim DateString As String = Format(FDate, "yyyy.MM.dd ") & FDate.ToLongTimeString
 
                     Dim LViewItem As New ListViewItemEx(FileName, FileF, 0, Extension)
-                    LViewItem.sLocation = Location
+                    LViewItem.Location = Location
                     ' Key index follows the Sort_By value used in SortListViewItemsArray: 0 is
                     ' name then path, 1 is folder then name, 2 is date then name.
                     LViewItem.Sort_ARRAY.Item(0) = FileName & "_" & FileF

@@ -1693,7 +1693,7 @@ Partial Public Class frmMain
                         Item.Sort_ARRAY(0) = ItemText & "_" & Itempath
                         Item.Sort_ARRAY(1) = Path.GetDirectoryName(Itempath) & "a_" & ItemText & " "
                         Item.Sort_ARRAY(2) = s.Sort_DateCreated
-                        Item.sLocation = CType(s.Location, Search_In)
+                        Item.Location = CType(s.Location, Search_In)
 
 
                         Dim Lastwrite As Date : Lastwrite = System.IO.File.GetLastWriteTime(Itempath)
@@ -1783,7 +1783,7 @@ Partial Public Class frmMain
             ' Walks backwards so that RemoveAt(i) further down does not skip the next item.
             For i As Integer = AllItems.Count - 1 To 0 Step -1
                 Dim Item As ListViewItemEx = CType(AllItems(i), ListViewItemEx)
-                Dim tmpLocationString As String : tmpLocationString = CStr(Item.sLocation)
+                Dim tmpLocationString As String : tmpLocationString = CStr(Item.Location)
                 Dim Itempath As String : Itempath = CStr(Item.Tag)
                 Dim InString As Integer : InString = Strings.InStr(Folders, tmpLocationString, CompareMethod.Binary)
                 If InString > 0 Then
@@ -1898,7 +1898,7 @@ Partial Public Class frmMain
                 Item.Extension = S.Extension
                 Item.Sort_DateCreated = CStr(S.Sort_ARRAY(2))
                 Item.Tag = CStr(S.Tag)
-                Item.Location = CInt(S.sLocation)
+                Item.Location = CInt(S.Location)
 
                 FilePut(1, Item)
             Next
