@@ -287,8 +287,8 @@ Public Class frmProp
     Private Sub HookBox_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles HookBox.KeyDown
         e.Handled = True
 
-        ' Backspace (8) and Enter (13) clear the box; the Tag keeps the last combination.
-        If e.KeyCode = 8 Or e.KeyCode = 13 Then
+        ' Backspace and Enter clear the box; the Tag keeps the last combination.
+        If e.KeyCode = Keys.Back Or e.KeyCode = Keys.Enter Then
             Call HookBox.Clear()
             Exit Sub
         End If
@@ -298,19 +298,19 @@ Public Class frmProp
 
         ' A modifier pressed on its own gives only its code, for example Control alone gives "17".
         If e.Alt Then
-            If e.KeyCode = 18 Then KeyName = ""
+            If e.KeyCode = Keys.Menu Then KeyName = ""
             KeysCode = CStr(18) & KeyName
         End If
 
         If e.Shift Then
-            If e.KeyCode = 16 Then KeyName = ""
+            If e.KeyCode = Keys.ShiftKey Then KeyName = ""
             KeysCode = CStr(16) & KeyName
         End If
 
         If e.Control Then
-            If e.KeyCode = 17 Then KeyName = ""
+            If e.KeyCode = Keys.ControlKey Then KeyName = ""
             KeysCode = CStr(17) & KeyName
-            If e.KeyCode = 18 Then KeyName = ""
+            If e.KeyCode = Keys.Menu Then KeyName = ""
             ' With Control and Alt held and key 65 the result is "17+18+65".
             If e.Alt Then
                 KeysCode = CStr(17) & "+" & CStr(18) & KeyName
@@ -374,26 +374,21 @@ Public Class frmProp
     ''' </summary>
     Private Function GetHotKeyName(ByVal Key As Keys) As String
 
-        Const Ctrl As Keys = CType(&H20000, Keys)
-        Const Shift As Keys = CType(&H10000, Keys)
-        Const Alt As Keys = CType(&H40000, Keys)
-
         Select Case Key
-            Case Keys.ControlKey : Key = Ctrl
-            Case Keys.ShiftKey : Key = Shift
-            Case Keys.Menu : Key = Alt
+            Case Keys.ControlKey : Key = Keys.Control
+            Case Keys.ShiftKey : Key = Keys.Shift
+            Case Keys.Menu : Key = Keys.Alt
         End Select
 
         ' Digit keys 48 to 57 are named D0 to D9; dropping the "D" leaves the digit, for example
         ' 53 gives "D5" and then "5".
-        If Key >= 48 And Key <= 57 Then
+        If Key >= Keys.D0 And Key <= Keys.D9 Then
             Dim Text As String = Key.ToString.ToUpper
             Text = Text.Replace("D", "")
             Return Text
         End If
 
-        Dim KKey As Keys = CType(Key, Keys)
-        Dim OutPut As String = TypeDescriptor.GetConverter(GetType(Keys)).ConvertToString(KKey).ToUpper
+        Dim OutPut As String = TypeDescriptor.GetConverter(GetType(Keys)).ConvertToString(Key).ToUpper
         ' A modifier flag with no key converts with a trailing "+None", which is removed after
         ' upper-casing.
         OutPut = OutPut.Replace("+NONE", "")
@@ -420,7 +415,7 @@ Public Class frmProp
         Call DeleteCache()
     End Sub
 
-    Private Sub TrackBar1_Scroll1(ByVal sender As Object, ByVal e As System.EventArgs) Handles TrackBar1.Scroll
+    Private Sub TrackBar1_Scroll(ByVal sender As Object, ByVal e As System.EventArgs) Handles TrackBar1.Scroll
 
         If chOpacity.Checked Then
             ' Converts percent to the fraction Form.Opacity expects, for example 60 gives 0.6.
@@ -450,11 +445,11 @@ Public Class frmProp
         Me.Bcol4.BackColor = GetItemColor(Module1._ItemColor.HLP)
         Me.Bcol5.BackColor = GetItemColor(Module1._ItemColor.PDF)
 
-        Col1 = CBool(XML.GetXMLVal("Settings", "EnableHighlightColor" & CStr(1), CStr(EnableColor)))
-        Col2 = CBool(XML.GetXMLVal("Settings", "EnableHighlightColor" & CStr(2), CStr(EnableColor)))
-        Col3 = CBool(XML.GetXMLVal("Settings", "EnableHighlightColor" & CStr(3), CStr(EnableColor)))
-        Col4 = CBool(XML.GetXMLVal("Settings", "EnableHighlightColor" & CStr(4), CStr(EnableColor)))
-        Col5 = CBool(XML.GetXMLVal("Settings", "EnableHighlightColor" & CStr(5), CStr(EnableColor)))
+        Col1 = CBool(XML.GetXMLVal("Settings", "EnableHighlightColor" & Module1._ItemColor.EXE, CStr(EnableColor)))
+        Col2 = CBool(XML.GetXMLVal("Settings", "EnableHighlightColor" & Module1._ItemColor.URL, CStr(EnableColor)))
+        Col3 = CBool(XML.GetXMLVal("Settings", "EnableHighlightColor" & Module1._ItemColor.TXT, CStr(EnableColor)))
+        Col4 = CBool(XML.GetXMLVal("Settings", "EnableHighlightColor" & Module1._ItemColor.HLP, CStr(EnableColor)))
+        Col5 = CBool(XML.GetXMLVal("Settings", "EnableHighlightColor" & Module1._ItemColor.PDF, CStr(EnableColor)))
 
         DisableCheckChanged = True
 
