@@ -11,16 +11,16 @@ Partial Public Class frmMain
     Private Shared m_vb6FormDefInstance As frmMain
     Private Shared m_InitializingDefInstance As Boolean
     ''' <summary>
-    ''' Only the process that creates the named mutex (MaMa True) builds and shows the form; a
-    ''' second start ends without touching the running one.
+    ''' Only the process that creates the named mutex (CreatedNew True) builds and shows the form;
+    ''' a second start ends without touching the running one.
     ''' </summary>
     <STAThread()> _
     Public Shared Sub Main()
-        Dim MaMa As Boolean
-        ' Asks for initial ownership; MaMa reports whether this call created the mutex, which is
-        ' the single-instance test.
-        Dim m As New System.Threading.Mutex(True, "QuickFind_{DA1CA58F-E4E5-4c87-9F7A-C7DAF7407800}", MaMa)
-        If MaMa = True Then
+        Dim CreatedNew As Boolean
+        ' Asks for initial ownership; CreatedNew reports whether this call created the mutex, which
+        ' is the single-instance test.
+        Dim m As New System.Threading.Mutex(True, "QuickFind_{DA1CA58F-E4E5-4c87-9F7A-C7DAF7407800}", CreatedNew)
+        If CreatedNew = True Then
             ' Default views are written only when the settings file is missing, before any setting
             ' is read.
             If FileExists(XML_File) = False Then
@@ -210,7 +210,7 @@ Partial Public Class frmMain
         NewDir = ShowInputBox(GetLngStringByName("Fav_04") & " " & NewDir, Me, NewDir, GetLngStringByName("String_NewFolder"), 0, 0, 0)
         If NewDir = "" Then Exit Sub
         Dim FullPath As String
-        FullPath = CStr(M.Tag & "\" & NewDir)
+        FullPath = M.Tag & "\" & NewDir
         Try
             If Directory.Exists(FullPath) = True Then
                 AddFavorite(FullPath)
@@ -232,15 +232,15 @@ Partial Public Class frmMain
         Dim rs As Resources.ResourceSet
         rs = GetResourceSet()
         ' Rebuilt on every popup so language changes show. Positions 0 to 2 are dispatched by
-        ' Index in C2RadioEventHandler, and Exit must stay last for C2EventHandler.
+        ' Index in CM1_OnClick, and Exit must stay last for CM1_Exit_OnClick.
         CM1.MenuItems.Clear()
         With CM1.MenuItems
-            .Add(rs.GetString("String_Search"), AddressOf C2RadioEventHandler)
-            .Add(rs.GetString("String_Options"), AddressOf C2RadioEventHandler)
-            .Add(rs.GetString("String_About"), AddressOf C2RadioEventHandler)
+            .Add(rs.GetString("String_Search"), AddressOf CM1_OnClick)
+            .Add(rs.GetString("String_Options"), AddressOf CM1_OnClick)
+            .Add(rs.GetString("String_About"), AddressOf CM1_OnClick)
             .Add("-") '3
             .Add("-") '4, wird nur angezeigt, wenn Recentfiles vorhanden
-            .Add(rs.GetString("String_Exit"), AddressOf C2EventHandler)
+            .Add(rs.GetString("String_Exit"), AddressOf CM1_Exit_OnClick)
         End With
 
         CM1.MenuItems(0).DefaultItem = True
@@ -313,7 +313,7 @@ Partial Public Class frmMain
                 Tb1.Undo()
         End Select
     End Sub
-    Public Sub C2RadioEventHandler(ByVal sender As Object, ByVal e As EventArgs)
+    Public Sub CM1_OnClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim DefaultmenuItem As MenuItem = CType(sender, MenuItem)
         Select Case DefaultmenuItem.Index
             Case 0 'Search
@@ -321,17 +321,17 @@ Partial Public Class frmMain
                 Me.WindowState = FormWindowState.Normal
                 Tb1.Focus()
             Case 1 'Options
-                ShowProperitesDialog()
+                ShowPropertiesDialog()
             Case 2
                 Dim frm As New frmInfo
                 ' Centres on the primary working area, for example width 1920 and form width 400
                 ' give x = 760.
                 frm.SetBounds(CInt((Screen.PrimaryScreen.WorkingArea.Width / 2) - (frm.Width / 2)), CInt((Screen.PrimaryScreen.WorkingArea.Height / 2) - (frm.Height / 2)), frm.Width, frm.Height)
-                frm.ShowDialog(CType(Me, Form))
+                frm.ShowDialog(Me)
         End Select
     End Sub
     'End
-    Public Sub C2EventHandler(ByVal sender As Object, ByVal e As EventArgs)
+    Public Sub CM1_Exit_OnClick(ByVal sender As Object, ByVal e As EventArgs)
         ' Only the last entry (Exit) closes the form; other positions are ignored.
         Dim ClickedOnMenuItem As MenuItem = CType(sender, MenuItem)
         Select Case ClickedOnMenuItem.Index
@@ -370,7 +370,7 @@ Partial Public Class frmMain
         End Try
     End Sub
     ''' <summary>
-    ''' With nothing selected the menu stays empty. Top-level positions are fixed and C1OnClickEvent
+    ''' With nothing selected the menu stays empty. Top-level positions are fixed and CM2_OnClick
     ''' dispatches on them: 2 Send To, 4 find target, 5 copy target, 6 change target, 9 rename, 11
     ''' properties.
     ''' </summary>
@@ -382,22 +382,22 @@ Partial Public Class frmMain
             Exit Sub
         End If
         With CM2.MenuItems
-            .Add(New MenuItemEx(rs.GetString("String_Run"), AddressOf C1OnClickEvent, Nothing, Nothing, Nothing, True, Nothing, Nothing))
-            .Add(New MenuItemEx(rs.GetString("String_Explorer"), AddressOf C1OnClickEvent, Nothing, Nothing, ImageList1.Images.Item(2), True, Nothing, Nothing))
+            .Add(New MenuItemEx(rs.GetString("String_Run"), AddressOf CM2_OnClick, Nothing, Nothing, Nothing, True, Nothing, Nothing))
+            .Add(New MenuItemEx(rs.GetString("String_Explorer"), AddressOf CM2_OnClick, Nothing, Nothing, ImageList1.Images.Item(2), True, Nothing, Nothing))
             .Add(New MenuItemEx(rs.GetString("String_SendTo"), Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing))
             .Add(New MenuItemEx("-", Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing))
-            .Add(New MenuItemEx(rs.GetString("String_FindTarget"), AddressOf C1OnClickEvent, Nothing, Nothing, ImageList1.Images.Item(6), True, Nothing, Nothing))
-            .Add(New MenuItemEx(rs.GetString("String_CopyTarget"), AddressOf C1OnClickEvent, Nothing, Nothing, ImageList1.Images.Item(7), True, Nothing, Nothing))
-            .Add(New MenuItemEx(rs.GetString("String_ChangeTarget"), AddressOf C1OnClickEvent, Nothing, Nothing, Nothing, True, Nothing, Nothing))
+            .Add(New MenuItemEx(rs.GetString("String_FindTarget"), AddressOf CM2_OnClick, Nothing, Nothing, ImageList1.Images.Item(6), True, Nothing, Nothing))
+            .Add(New MenuItemEx(rs.GetString("String_CopyTarget"), AddressOf CM2_OnClick, Nothing, Nothing, ImageList1.Images.Item(7), True, Nothing, Nothing))
+            .Add(New MenuItemEx(rs.GetString("String_ChangeTarget"), AddressOf CM2_OnClick, Nothing, Nothing, Nothing, True, Nothing, Nothing))
             .Add(New MenuItemEx("-", Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing))
-            .Add(New MenuItemEx(rs.GetString("String_Copy"), AddressOf C1OnClickEvent, Nothing, Nothing, ImageList1.Images.Item(14), True, Nothing, Nothing))
-            .Add(New MenuItemEx(rs.GetString("String_Rename"), AddressOf C1OnClickEvent, Nothing, Nothing, ImageList1.Images.Item(3), True, Nothing, Nothing))
-            .Add(New MenuItemEx(rs.GetString("String_Delete"), AddressOf C1OnClickEvent, Nothing, Nothing, ImageList1.Images.Item(4), True, Nothing, Nothing))
+            .Add(New MenuItemEx(rs.GetString("String_Copy"), AddressOf CM2_OnClick, Nothing, Nothing, ImageList1.Images.Item(14), True, Nothing, Nothing))
+            .Add(New MenuItemEx(rs.GetString("String_Rename"), AddressOf CM2_OnClick, Nothing, Nothing, ImageList1.Images.Item(3), True, Nothing, Nothing))
+            .Add(New MenuItemEx(rs.GetString("String_Delete"), AddressOf CM2_OnClick, Nothing, Nothing, ImageList1.Images.Item(4), True, Nothing, Nothing))
             .Add(New MenuItemEx(rs.GetString("String_Prop"), Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing))
         End With
 
 
-        'Submenu: Proberties
+        'Submenu: Properties
         CM2.MenuItems(11).MenuItems.Add(New MenuItemEx(rs.GetString("String_Shortcut"), AddressOf CM2_OnClick_ShowProp, Nothing, Nothing, Nothing, True, Nothing, Nothing))
         CM2.MenuItems(11).MenuItems.Add(New MenuItemEx(rs.GetString("String_Target"), AddressOf CM2_OnClick_ShowProp, Nothing, Nothing, Nothing, True, Nothing, Nothing))
 
@@ -445,7 +445,7 @@ Partial Public Class frmMain
     ''' Indices 0 to 6 first check that the first selected file exists; a missing file offers
     ''' removal and ends the handler. Copy, Rename and Delete skip that check.
     ''' </summary>
-    Public Sub C1OnClickEvent(ByVal sender As Object, ByVal e As EventArgs)
+    Public Sub CM2_OnClick(ByVal sender As Object, ByVal e As EventArgs)
         Dim SelectedCount As Integer
         Dim Item As ListViewItemEx
         Dim SelectedItemIndex As Integer
@@ -636,7 +636,7 @@ Partial Public Class frmMain
                     End If
                 Case ShowLink.PATH_InExplorer
                     Dim Pfad As String
-                    Pfad = CStr(Directory.GetParent(Path).FullName)
+                    Pfad = Directory.GetParent(Path).FullName
                     Shell("explorer.exe /e,""" & Pfad & """", AppWinStyle.NormalFocus)
             End Select
         Catch ex As Exception
@@ -670,22 +670,22 @@ Partial Public Class frmMain
         Dim ext As String
         SelectedItemCount = LV.SelectedItems.Count
         Dim Item As ListViewItemEx
-        Dim SelectedpathPath As String
-        Dim SelectedpathText As String
+        Dim SelectedItemPath As String
+        Dim SelectedItemText As String
         For SelectedItemIndex As Integer = 0 To SelectedItemCount - 1
             Try
                 Item = CType(LV.SelectedItems(SelectedItemIndex), ListViewItemEx)
-                SelectedpathPath = CStr(Item.Tag)
-                SelectedpathText = Item.Text
-                ext = Path.GetExtension(SelectedpathPath).ToLower
+                SelectedItemPath = CStr(Item.Tag)
+                SelectedItemText = Item.Text
+                ext = Path.GetExtension(SelectedItemPath).ToLower
                 Select Case ext
                     Case ".lnk"
-                        SelectedpathPath = CStr(GetTarget(CType(Item.Tag, String)))
-                        If FileExists(SelectedpathPath) = False Then Exit Select
-                        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Key).SetValue(SelectedpathText, SelectedpathPath)
+                        SelectedItemPath = CStr(GetTarget(CType(Item.Tag, String)))
+                        If FileExists(SelectedItemPath) = False Then Exit Select
+                        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Key).SetValue(SelectedItemText, SelectedItemPath)
                     Case ".url"
-                        SelectedpathPath = CStr(Item.Tag)
-                        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Key).SetValue(SelectedpathText, SelectedpathPath)
+                        SelectedItemPath = CStr(Item.Tag)
+                        Microsoft.Win32.Registry.LocalMachine.CreateSubKey(Key).SetValue(SelectedItemText, SelectedItemPath)
                 End Select
             Catch ex As Exception
                 MsgBox(ex.Message, CType(MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, MsgBoxStyle))
@@ -702,8 +702,8 @@ Partial Public Class frmMain
         SelectedItemCount = LV.SelectedItems.Count
         ' The all-users startup path is built from the last folder names of the current user's
         ' Programs and Startup folders, appended to the all-users start menu.
-        Dim tempAutoStartApps As Object = Path.GetFileNameWithoutExtension(GetPath(Environment.SpecialFolder.Startup))
-        Dim tempStartMenuPrograms As Object = Path.GetFileNameWithoutExtension(GetPath(Environment.SpecialFolder.Programs))
+        Dim StartupFolderName As String = Path.GetFileNameWithoutExtension(GetPath(Environment.SpecialFolder.Startup))
+        Dim ProgramsFolderName As String = Path.GetFileNameWithoutExtension(GetPath(Environment.SpecialFolder.Programs))
         Dim ext As String
         Dim FilePath_A As String
         Dim SelectedItem As ListViewItemEx
@@ -717,7 +717,7 @@ Partial Public Class frmMain
             Case Module1.SendTo.Autostart
                 TargetPath = GetPath(Environment.SpecialFolder.Startup)
             Case Module1.SendTo.AutostartAllUsers
-                TargetPath = CStr(GetAllUsersPath(AllUsersPath.Startmenu) & "\" & tempStartMenuPrograms & "\" & tempAutoStartApps)
+                TargetPath = GetAllUsersPath(AllUsersPath.Startmenu) & "\" & ProgramsFolderName & "\" & StartupFolderName
             Case Module1.SendTo.Desktop
                 TargetPath = GetPath(Environment.SpecialFolder.DesktopDirectory)
             Case Module1.SendTo.DesktopAllUsers
@@ -858,7 +858,7 @@ Partial Public Class frmMain
             If NewName = "" Then Exit Function
             If NewName = FiName Then Exit Function
 
-            NewFilePath = CStr(Directory.GetParent(LinkPath).FullName)
+            NewFilePath = Directory.GetParent(LinkPath).FullName
             ' The new name keeps the old extension.
             NewFile = NewFilePath & "\" & NewName & ext
 
@@ -1240,7 +1240,7 @@ Partial Public Class frmMain
             Item = CType(ModLinks.ListViewItems.Item(i), ListViewItemEx)
             Dim ChkPath As String
             ChkPath = CStr(Item.Tag)
-            Dim CheckPath As String
+            Dim RootPath As String
             Dim TargetPath As String
             Dim NotExists As Boolean
             If Item.Extension.ToLower = ".lnk" Then
@@ -1249,8 +1249,8 @@ Partial Public Class frmMain
                     ' The drive root is checked before Dir, so a target on a missing volume counts
                     ' as dead without probing the file. For example "E:\Tools\a.exe" with no E:
                     ' gives a missing "E:\".
-                    CheckPath = Path.GetPathRoot(TargetPath)
-                    NotExists = Not Directory.Exists(CheckPath)
+                    RootPath = Path.GetPathRoot(TargetPath)
+                    NotExists = Not Directory.Exists(RootPath)
                     'Kein Volume
                     If NotExists = True Then tmpItems.Add(Item) : Continue For
                     If Dir(TargetPath, FileAttribute.ReadOnly Or FileAttribute.Hidden Or FileAttribute.System Or FileAttribute.Volume Or FileAttribute.Directory Or FileAttribute.Archive) = "" Then tmpItems.Add(Item) : Continue For
@@ -1300,9 +1300,7 @@ Partial Public Class frmMain
 
 
         ' A False from the caller always wins; True defers to the UseSmartSort setting.
-        If SmartSort = False Then
-            SmartSort = False
-        Else
+        If SmartSort = True Then
             SmartSort = CBool(GetXMLVal("Settings", "UseSmartSort", CStr(True)))
         End If
 
@@ -1322,16 +1320,16 @@ Partial Public Class frmMain
             ' Smart sort builds one key string per match; Array.Sort then orders the matched items
             ' by those keys. Replace and InStr with CompareMethod.Text ignore case.
             If SmartSort = True Then
-                Dim tmpILength As Integer
+                Dim MatchCount As Integer
                 Dim DisplayedItemsArray As Array
-                Dim tmpIArray As Array
+                Dim SortKeys As Array
                 Dim BezeichnungA As String
-                tmpILength = tmpItems.Count
-                tmpIArray = Array.CreateInstance(GetType(String), tmpILength)
-                DisplayedItemsArray = Array.CreateInstance(GetType(ListViewItemEx), tmpILength)
+                MatchCount = tmpItems.Count
+                SortKeys = Array.CreateInstance(GetType(String), MatchCount)
+                DisplayedItemsArray = Array.CreateInstance(GetType(ListViewItemEx), MatchCount)
                 BezeichnungA = ""
                 tmpItems.CopyTo(DisplayedItemsArray)
-                For i As Integer = 0 To tmpILength - 1 Step 1
+                For i As Integer = 0 To MatchCount - 1 Step 1
                     Dim L As ListViewItemEx = CType(tmpItems.Item(i), ListViewItemEx)
                     BezeichnungA = L.Text
                     ' Key examples: "Tool deinstallieren" becomes "Tool" & Chr(255) &
@@ -1351,9 +1349,9 @@ Partial Public Class frmMain
                     If Strings.InStr(BezeichnungA, " ", CompareMethod.Text) = 0 Then
                         BezeichnungA = Chr(0) & SearchWord & BezeichnungA
                     End If
-                    tmpIArray.SetValue(BezeichnungA, i)
+                    SortKeys.SetValue(BezeichnungA, i)
                 Next
-                Array.Sort(tmpIArray, DisplayedItemsArray)
+                Array.Sort(SortKeys, DisplayedItemsArray)
                 tmpItems.Clear()
                 tmpItems.AddRange(DisplayedItemsArray)
             End If
@@ -1466,8 +1464,8 @@ Partial Public Class frmMain
         CreationTime = System.IO.File.GetCreationTime(Itempath)
 
         Try
-            TargetLocationString = CStr(Directory.GetParent(GetPath(System.Environment.SpecialFolder.DesktopDirectory)).FullName)
-            TargetLocationString = CStr(Directory.GetParent(TargetLocationString).FullName)
+            TargetLocationString = Directory.GetParent(GetPath(System.Environment.SpecialFolder.DesktopDirectory)).FullName
+            TargetLocationString = Directory.GetParent(TargetLocationString).FullName
             TargetLocationString = Mid(Replace(Path.GetDirectoryName(Itempath), TargetLocationString, "", 1, , CompareMethod.Text).ToUpper, 2)
         Catch ex As Exception
             TargetLocationString = "???"
@@ -1476,12 +1474,10 @@ Partial Public Class frmMain
         ' as String_Unknown.
         Select Case ToolTipItem.Extension
             Case ".lnk"
-                sCut = CType(Shell.CreateShortcut(CType(Itempath, String)), IWshRuntimeLibrary.IWshShortcut)
+                sCut = CType(Shell.CreateShortcut(Itempath), IWshRuntimeLibrary.IWshShortcut)
                 ShortCutName = sCut.TargetPath
                 TargetDescription = sCut.Description
-                If TargetDescription = "" Then
-                    TargetDescription = ""
-                Else
+                If TargetDescription <> "" Then
                     TargetDescription = GetLngStringByName("String_Comment") & ": " & TargetDescription
                 End If
                 ' The comment line appears only when it is longer than 14 characters including its
@@ -1491,7 +1487,7 @@ Partial Public Class frmMain
                 Else : TargetDescription = ""
                 End If
             Case ".url"
-                iURL = CType(Shell.CreateShortcut(CType(Itempath, String)), IWshRuntimeLibrary.IWshURLShortcut)
+                iURL = CType(Shell.CreateShortcut(Itempath), IWshRuntimeLibrary.IWshURLShortcut)
                 ShortCutName = iURL.TargetPath
                 TargetDescription = ""
         End Select
@@ -1511,7 +1507,7 @@ Partial Public Class frmMain
     ''' function keys make.
     ''' </summary>
     Private Sub frmMain_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles MyBase.KeyDown
-        Dim ToolTipText As String
+        Dim ItemPath As String
         Dim ItemIndex As Integer
         Dim Item As ListViewItemEx
         If LabelEditing Then Exit Sub
@@ -1542,11 +1538,11 @@ Partial Public Class frmMain
             If LV.SelectedItems.Count = 0 Then Exit Sub
 
             Item = CType(LV.SelectedItems(0), ListViewItemEx)
-            ToolTipText = CStr(Item.Tag)
+            ItemPath = CStr(Item.Tag)
             ItemIndex = Item.Index
             Select Case e.KeyCode
                 Case Keys.F2, Keys.F6, Keys.F7, Keys.F8
-                    If FileExists(ToolTipText) = False Then
+                    If FileExists(ItemPath) = False Then
                         DeleteOldLink(ItemIndex, Item)
                         Exit Sub
                     End If
@@ -1561,7 +1557,7 @@ Partial Public Class frmMain
                 Case Keys.F8
                     ShowSelectedLinkTargets(ShowLink.PATH_InExplorer)
                 Case Keys.F10
-                    UpdateLinkTarget(ToolTipText, False)
+                    UpdateLinkTarget(ItemPath, False)
                 Case Else
             End Select
         Catch ex As Exception
@@ -1608,7 +1604,7 @@ Partial Public Class frmMain
         Dim Folders As String = CFG.Folders
         ' An empty list scans Search_In 0, as Proc_GetAllLinks does.
         If Folders = "" Then Folders = "0"
-        Dim Resize As Boolean = True
+        Dim EnableByDefault As Boolean = True
 
         ' Every watcher is switched off for the whole load. This method never switches them back
         ' on.
@@ -1630,11 +1626,11 @@ Partial Public Class frmMain
         Dim clrhlp As Color = GetItemColor(_ItemColor.HLP)
         Dim clrpdf As Color = GetItemColor(_ItemColor.PDF)
 
-        EnColor_exe = CBool(GetXMLVal("Settings", "EnableHighlightColor" & 1, CStr(Resize)))
-        EnColor_url = CBool(GetXMLVal("Settings", "EnableHighlightColor" & 2, CStr(Resize)))
-        EnColor_txt = CBool(GetXMLVal("Settings", "EnableHighlightColor" & 3, CStr(Resize)))
-        EnColor_hlp = CBool(GetXMLVal("Settings", "EnableHighlightColor" & 4, CStr(Resize)))
-        EnColor_pdf = CBool(GetXMLVal("Settings", "EnableHighlightColor" & 5, CStr(Resize)))
+        EnColor_exe = CBool(GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.EXE, CStr(EnableByDefault)))
+        EnColor_url = CBool(GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.URL, CStr(EnableByDefault)))
+        EnColor_txt = CBool(GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.TXT, CStr(EnableByDefault)))
+        EnColor_hlp = CBool(GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.HLP, CStr(EnableByDefault)))
+        EnColor_pdf = CBool(GetXMLVal("Settings", "EnableHighlightColor" & _ItemColor.PDF, CStr(EnableByDefault)))
 
         'Change SearchIn (on the window's own thread: Mono's LinkLabel breaks when another thread paints it)
         Invoke(New MethodInvoker(Sub()
@@ -1891,16 +1887,16 @@ Partial Public Class frmMain
             FileClose(1) ' Dateizugriff beenden.
             FileOpen(1, CacheFilePath, OpenMode.Random, , , CacheRecordLength)
             For Index As Integer = 0 To AllItems.Count - 1
-                Dim S As ListViewItemEx
-                Dim Item As StructureItem
-                S = CType(AllItems(Index), ListViewItemEx)
-                Item.ColorIndex = S.ColorIndex
-                Item.Extension = S.Extension
-                Item.Sort_DateCreated = CStr(S.Sort_ARRAY(2))
-                Item.Tag = CStr(S.Tag)
-                Item.Location = CInt(S.Location)
+                Dim Item As ListViewItemEx
+                Dim s As StructureItem
+                Item = CType(AllItems(Index), ListViewItemEx)
+                s.ColorIndex = Item.ColorIndex
+                s.Extension = Item.Extension
+                s.Sort_DateCreated = CStr(Item.Sort_ARRAY(2))
+                s.Tag = CStr(Item.Tag)
+                s.Location = CInt(Item.Location)
 
-                FilePut(1, Item)
+                FilePut(1, s)
             Next
 
             FileClose(1) ' Dateizugriff beenden.
@@ -2034,7 +2030,7 @@ Partial Public Class frmMain
     Private Sub GetLngCaptions()
         Dim rs As Resources.ResourceSet
         rs = GetResourceSet()
-        Dim ContextMenuArray As Array
+        Dim MainMenuItems As Array
         Dim MCM_File As MenuItemEx2
         Dim MCM_Favorites As MenuItemEx2
         Dim MCM_View As MenuItemEx2
@@ -2101,14 +2097,14 @@ Partial Public Class frmMain
             .MenuItems.Item(4).Shortcut = Shortcut.F1
         End With
         'Merge All Menu
-        ContextMenuArray = Array.CreateInstance(GetType(MenuItemEx2), 4)
-        ContextMenuArray.SetValue(MCM_File, 0)
-        ContextMenuArray.SetValue(MCM_View, 1)
-        ContextMenuArray.SetValue(MCM_Favorites, 2)
-        ContextMenuArray.SetValue(MCM_Help, 3)
+        MainMenuItems = Array.CreateInstance(GetType(MenuItemEx2), 4)
+        MainMenuItems.SetValue(MCM_File, 0)
+        MainMenuItems.SetValue(MCM_View, 1)
+        MainMenuItems.SetValue(MCM_Favorites, 2)
+        MainMenuItems.SetValue(MCM_Help, 3)
         Dim MenuEx1 As New MainMenu()
         MenuEx1.MenuItems.Clear()
-        MenuEx1.MenuItems.AddRange(CType(ContextMenuArray, MenuItem()))
+        MenuEx1.MenuItems.AddRange(CType(MainMenuItems, MenuItem()))
         Me.Menu = MenuEx1
         AddHandler MCM_File.Popup, AddressOf mnu_Eventhandler_File_OnPopup
         AddHandler MCM_View.Popup, AddressOf mnu_Eventhandler_View_OnPopup
@@ -2118,18 +2114,18 @@ Partial Public Class frmMain
     Public Function BuildSortContextmenu() As Array
         Dim rs As Resources.ResourceSet
         rs = GetResourceSet()
-        Dim MCMISORTPre As Array
-        MCMISORTPre = Array.CreateInstance(GetType(MenuItemEx), 8)
-        MCMISORTPre.SetValue(New MenuItemEx(rs.GetString("String_ByName"), AddressOf C5OnClickEvent, Nothing, 0, Nothing, True, Nothing, Nothing), 0)
-        MCMISORTPre.SetValue(New MenuItemEx(rs.GetString("String_ByPath"), AddressOf C5OnClickEvent, Nothing, 1, Nothing, True, Nothing, Nothing), 1)
-        MCMISORTPre.SetValue(New MenuItemEx(rs.GetString("String_ByDate"), AddressOf C5OnClickEvent, Nothing, 2, Nothing, True, Nothing, Nothing), 2)
-        MCMISORTPre.SetValue(New MenuItemEx("-", Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing), 3)
-        MCMISORTPre.SetValue(New MenuItemEx(rs.GetString("String_Sort1"), AddressOf C5OnClickEvent, Nothing, 4, Nothing, True, Nothing, Nothing), 4)
-        MCMISORTPre.SetValue(New MenuItemEx(rs.GetString("String_Sort2"), AddressOf C5OnClickEvent, Nothing, 5, Nothing, True, Nothing, Nothing), 5)
-        MCMISORTPre.SetValue(New MenuItemEx("-", Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing), 6)
-        MCMISORTPre.SetValue(New MenuItemEx("Smart Sort", AddressOf C5OnClickEvent, Nothing, 7, Nothing, True, Nothing, Nothing), 7)
+        Dim SortMenuItems As Array
+        SortMenuItems = Array.CreateInstance(GetType(MenuItemEx), 8)
+        SortMenuItems.SetValue(New MenuItemEx(rs.GetString("String_ByName"), AddressOf C5OnClickEvent, Nothing, 0, Nothing, True, Nothing, Nothing), 0)
+        SortMenuItems.SetValue(New MenuItemEx(rs.GetString("String_ByPath"), AddressOf C5OnClickEvent, Nothing, 1, Nothing, True, Nothing, Nothing), 1)
+        SortMenuItems.SetValue(New MenuItemEx(rs.GetString("String_ByDate"), AddressOf C5OnClickEvent, Nothing, 2, Nothing, True, Nothing, Nothing), 2)
+        SortMenuItems.SetValue(New MenuItemEx("-", Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing), 3)
+        SortMenuItems.SetValue(New MenuItemEx(rs.GetString("String_Sort1"), AddressOf C5OnClickEvent, Nothing, 4, Nothing, True, Nothing, Nothing), 4)
+        SortMenuItems.SetValue(New MenuItemEx(rs.GetString("String_Sort2"), AddressOf C5OnClickEvent, Nothing, 5, Nothing, True, Nothing, Nothing), 5)
+        SortMenuItems.SetValue(New MenuItemEx("-", Nothing, Nothing, Nothing, Nothing, True, Nothing, Nothing), 6)
+        SortMenuItems.SetValue(New MenuItemEx("Smart Sort", AddressOf C5OnClickEvent, Nothing, 7, Nothing, True, Nothing, Nothing), 7)
         rs.Dispose()
-        Return MCMISORTPre
+        Return SortMenuItems
     End Function
     Public Sub mnu_Eventhandler_File_OnPopup(ByVal sender As Object, ByVal e As EventArgs)
         Dim language As String
@@ -2177,9 +2173,9 @@ Partial Public Class frmMain
         Dim Subdirectories() As String
         Subdirectories = Directory.GetDirectories(path)
         Dim Attributes As FileAttribute
-        Dim tmpFilePath As String
-        Dim RecentFiles() As String
-        Dim tmpFileTitle As String
+        Dim FilePath As String
+        Dim Files() As String
+        Dim FileTitle As String
         Dim FolderName As String
         FolderName = IO.Path.GetFileName(path)
         Dim NewMenuItemEx As MenuItemEx
@@ -2208,14 +2204,14 @@ Partial Public Class frmMain
             Next
 
             'Add Filenames
-            RecentFiles = Directory.GetFiles(path)
-            For Each tmpFilePath In RecentFiles
-                Attributes = FileSystem.GetAttr(tmpFilePath)
+            Files = Directory.GetFiles(path)
+            For Each FilePath In Files
+                Attributes = FileSystem.GetAttr(FilePath)
                 If (Attributes And FileAttribute.System) = FileAttribute.System Then
                 Else
-                    tmpFileTitle = IO.Path.GetFileNameWithoutExtension(tmpFilePath)
+                    FileTitle = IO.Path.GetFileNameWithoutExtension(FilePath)
                     ' The leading "&" makes the first letter the access key.
-                    NewMenuItemEx = New MenuItemEx("&" & tmpFileTitle, AddressOf RecentMenuEvents, Nothing, CStr(tmpFilePath), Nothing, True, Nothing, clsAPI.GetDefaultIcon(tmpFilePath, clsAPI.IconSize.Small))
+                    NewMenuItemEx = New MenuItemEx("&" & FileTitle, AddressOf RecentMenuEvents, Nothing, FilePath, Nothing, True, Nothing, clsAPI.GetDefaultIcon(FilePath, clsAPI.IconSize.Small))
                     m.MenuItems.Add(NewMenuItemEx)
                 End If
             Next
@@ -2252,7 +2248,7 @@ Partial Public Class frmMain
             Case 0
                 ShowCustomDialog()
             Case 2
-                ShowProperitesDialog(2)
+                ShowPropertiesDialog(2)
             Case 5
                 ShowDeadLinks()
             Case 6
@@ -2264,7 +2260,7 @@ Partial Public Class frmMain
         Dim M As MenuItemEx = CType(sender, MenuItemEx)
         Select Case M.Index
             Case 0
-                ShowProperitesDialog()
+                ShowPropertiesDialog()
             Case 3
                 Me.Close()
         End Select
@@ -2281,7 +2277,7 @@ Partial Public Class frmMain
             Case 4
                 Dim Ifd As New frmInfo
                 Ifd.StartPosition = FormStartPosition.CenterParent
-                Ifd.ShowDialog(CType(Me, Form))
+                Ifd.ShowDialog(Me)
 
         End Select
     End Sub
@@ -2306,34 +2302,34 @@ Partial Public Class frmMain
     ''' "+"; a non-zero GetAsyncKeyState result counts as pressed. With two keys, the first one is
     ''' ignored while both keys polled at the start are held.
     ''' </summary>
-    Private Sub _Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles HookTimer.Tick
+    Private Sub HookTimer_Tick(ByVal sender As Object, ByVal e As System.EventArgs) Handles HookTimer.Tick
         Dim validate As String
-        Dim tmpKeyCodes As String()
-        Dim CTRL As Boolean
-        Dim Down, Up, Cap As Boolean
+        Dim KeyCodes As String()
+        Dim CtrlAltDown As Boolean
+        Dim Key1Down, Key2Down, Key3Down As Boolean
         validate = HotKeyCodes
-        CTRL = False
+        CtrlAltDown = False
         If validate = "" Then Exit Sub
-        tmpKeyCodes = validate.Split("+"c)
-        Down = CBool(GetAsyncKeyState(&H11)) : Up = CBool(GetAsyncKeyState(&H12))
-        If Down And Up = True Then CTRL = True
-        Select Case tmpKeyCodes.Length
+        KeyCodes = validate.Split("+"c)
+        Key1Down = CBool(GetAsyncKeyState(Keys.ControlKey)) : Key2Down = CBool(GetAsyncKeyState(Keys.Menu))
+        If Key1Down And Key2Down = True Then CtrlAltDown = True
+        Select Case KeyCodes.Length
             Case 1
-                validate = CStr(GetAsyncKeyState(CLng(tmpKeyCodes(0))))
-                Down = CBool(GetAsyncKeyState(CLng(tmpKeyCodes(0))))
-                Up = True
-                Cap = True
+                validate = CStr(GetAsyncKeyState(CInt(KeyCodes(0))))
+                Key1Down = CBool(GetAsyncKeyState(CInt(KeyCodes(0))))
+                Key2Down = True
+                Key3Down = True
             Case 2
-                Down = CBool(GetAsyncKeyState(CLng(tmpKeyCodes(0))))
-                Down = Down And Not CTRL
-                Up = CBool(GetAsyncKeyState(CLng(tmpKeyCodes(1))))
-                Cap = True
+                Key1Down = CBool(GetAsyncKeyState(CInt(KeyCodes(0))))
+                Key1Down = Key1Down And Not CtrlAltDown
+                Key2Down = CBool(GetAsyncKeyState(CInt(KeyCodes(1))))
+                Key3Down = True
             Case 3
-                Down = CBool(GetAsyncKeyState(CLng(tmpKeyCodes(0))))
-                Up = CBool(GetAsyncKeyState(CLng(tmpKeyCodes(1))))
-                Cap = CBool(GetAsyncKeyState(CLng(tmpKeyCodes(2))))
+                Key1Down = CBool(GetAsyncKeyState(CInt(KeyCodes(0))))
+                Key2Down = CBool(GetAsyncKeyState(CInt(KeyCodes(1))))
+                Key3Down = CBool(GetAsyncKeyState(CInt(KeyCodes(2))))
         End Select
-        If Down And Up And Cap = True Then
+        If Key1Down And Key2Down And Key3Down = True Then
             If Me.WindowState = FormWindowState.Normal Then
                 ' When the window is already normal but not active, AppActivate finds it by the
                 ' title "QuickFind".
@@ -2519,7 +2515,7 @@ Partial Public Class frmMain
                 Item = CType(ModLinks.ListViewItems.Item(i), ListViewItemEx)
                 ChkPath = CStr(Item.Tag)
                 If LCase(OldFilePath) = LCase(ChkPath) Then
-                    With CType(ModLinks.ListViewItems(i), ListViewItemEx)
+                    With Item
                         'Set new name
                         .Text = NewName
                         Dim NewTag As String : NewTag = NewFilePath
@@ -2538,8 +2534,7 @@ Partial Public Class frmMain
         UpdateList(True)
     End Sub
     Public Sub UpdateList(ByVal SortList As Boolean)
-        Dim LastCount As Integer
-        LastCount = Me.LV.Items.Count
+
         If SortList = True Then
             ModLinks.ListViewItems.AddRange(SortListViewItemsArray(ModLinks.CurrentView.SortBy, ModLinks.CurrentView.Reverse))
         End If
@@ -2610,17 +2605,17 @@ Partial Public Class frmMain
     ''' <summary>
     ''' TabIndex picks the tab; the colour entry of the View menu passes 2.
     ''' </summary>
-    Public Sub ShowProperitesDialog(Optional ByVal TabIndex As Integer = 0)
+    Public Sub ShowPropertiesDialog(Optional ByVal TabIndex As Integer = 0)
         Dim FrmProp As New frmProp
         FrmProp.cTab2.SelectedIndex = TabIndex
-        FrmProp.ShowDialog(CType(Me, Form))
+        FrmProp.ShowDialog(Me)
 
     End Sub
 
     Public Sub ShowCustomDialog()
         If t.ThreadState = ThreadState.Running Then Exit Sub
         Dim chn As New frmChainer
-        chn.ShowDialog(CType(Me, Form))
+        chn.ShowDialog(Me)
         ' The dialog may have changed or deleted the current view: load the one LastIndex names.
         GetCurrentViewByIndex(CInt(GetXMLVal("Settings", "LastIndex", CStr(2))))
         ModLinks.FirstUpdate = False
@@ -2628,7 +2623,7 @@ Partial Public Class frmMain
     End Sub
     Public Sub ShowInfoDialog()
         Dim Ifd As New frmInfo
-        Ifd.ShowDialog(CType(Me, Form))
+        Ifd.ShowDialog(Me)
     End Sub
     ''' <summary>
     ''' Reads CustomView0, CustomView1 and so on until a Description is empty; entries after such a
@@ -2640,30 +2635,27 @@ Partial Public Class frmMain
         Dim x As String = ""
         Dim i As Integer = 0, j As Integer = 0
         Dim F As _SortOrder
-        Dim s As String
         Dim tmpIcon As Icon
-        Dim Menu As MenuItemEx
+        Dim ViewMenuItem As MenuItemEx
         Do
             x = GetXMLVal("CustomView" & i, "Description", "")
             If x <> "" Then
                 j = j + 1
-                Dim tmpF As New _SortOrder
-                F = tmpF
-                F.Index = CInt(i)
+                F = New _SortOrder
+                F.Index = i
                 F.Desc = GetXMLVal("CustomView" & i, "Description", "Desktop & Startmenu")
                 F.Folders = GetXMLVal("CustomView" & i, "Folders", "0;1;2;3")
                 F.Reverse = CBool(GetXMLVal("CustomView" & i, "Reverse", CStr(False)))
                 F.SortBy = CType(CInt(GetXMLVal("CustomView" & i, "SortBy", CStr(1))), Sort_By)
                 F.IconFile = GetXMLVal("CustomView" & i, "IconFile", "")
 
-                s = F.IconFile
-                If FileExists(s) Then
-                    tmpIcon = clsAPI.GetDefaultIcon(s, clsAPI.IconSize.Small)
+                If FileExists(F.IconFile) Then
+                    tmpIcon = clsAPI.GetDefaultIcon(F.IconFile, clsAPI.IconSize.Small)
                 Else : tmpIcon = Nothing
                 End If
 
-                Menu = New MenuItemEx(F.Desc, AddressOf CM_Custom_OnClick, Nothing, F, Nothing, True, Nothing, tmpIcon)
-                contextMenuEx.MenuItems.Add(Menu)
+                ViewMenuItem = New MenuItemEx(F.Desc, AddressOf CM_Custom_OnClick, Nothing, F, Nothing, True, Nothing, tmpIcon)
+                contextMenuEx.MenuItems.Add(ViewMenuItem)
             End If
             i = i + 1
         Loop While x <> ""
@@ -2713,26 +2705,26 @@ Partial Public Class frmMain
         End Select
 
     End Sub
-    Dim a, b As Double
+    Dim FadeOpacity, FadeAngle As Double
     Dim FadeIn As Boolean
     Dim AllowOpacity As Boolean
     ''' <summary>
-    ''' Fade-in: b grows by π/90 per tick and opacity is 3·sin(b). The timer stops once it reaches
-    ''' the target. For example a target of 0.5 needs 5 ticks (3·sin(5π/90) ≈ 0.52), and 1 needs 10
-    ''' ticks (≈ 1.03, which Form.Opacity caps at 1).
+    ''' Fade-in: FadeAngle grows by π/90 per tick and opacity is 3·sin(FadeAngle). The timer stops
+    ''' once it reaches the target. For example a target of 0.5 needs 5 ticks (3·sin(5π/90) ≈ 0.52),
+    ''' and 1 needs 10 ticks (≈ 1.03, which Form.Opacity caps at 1).
     ''' </summary>
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         Dim Opa As Double
         If FadeIn = True Then
-            b = b + (Math.PI / 90)
-            a = Math.Sin(b) * 3
+            FadeAngle = FadeAngle + (Math.PI / 90)
+            FadeOpacity = Math.Sin(FadeAngle) * 3
             If AllowOpacity = True Then
                 Opa = CDbl(GetXMLVal("Settings", "Opacity", CStr(0.5)))
             Else
                 Opa = 1
             End If
-            Me.Opacity = a
-            If a >= Opa Then Timer1.Stop()
+            Me.Opacity = FadeOpacity
+            If FadeOpacity >= Opa Then Timer1.Stop()
         End If
     End Sub
     ''' <summary>
