@@ -21,15 +21,12 @@ Public Module modMain
             If Result <> -1 Then
                 zFolder = LinkTarget
             End If
-            If zFolder = "" AndAlso LinkTarget <> "" Then
-
-            End If
 
             'Programm Path Suche über Registry
             ' Compared with "\" separators, as the pattern has them, whichever the system uses.
             If zFolder.Replace(Path.DirectorySeparatorChar, "\"c) Like "*:\*\{*}" Then
                 Dim DisplayName As String
-                Dim ProgrammNames() As String
+                Dim ProgrammFolders() As String
                 ' The last path segment, a braced name, is used as the uninstall subkey name.
                 Dim FolderName As String = System.IO.Path.GetFileNameWithoutExtension(zFolder)
                 Dim ProgrammFolder, Publisher As String
@@ -43,11 +40,11 @@ Public Module modMain
                         ProgrammFolder = CType(UninstallKey.GetValue("InstallLocation"), String)
                         If ProgrammFolder = "" Then
                             DisplayName = CType(UninstallKey.GetValue("DisplayName"), String)
-                            ProgrammNames = System.IO.Directory.GetDirectories(GetPath(Environment.SpecialFolder.ProgramFiles))
-                            zFolder = FindProgrammNameFolderPath(DisplayName, ProgrammNames)
+                            ProgrammFolders = System.IO.Directory.GetDirectories(GetPath(Environment.SpecialFolder.ProgramFiles))
+                            zFolder = FindProgrammNameFolderPath(DisplayName, ProgrammFolders)
                             If zFolder = "" Then
                                 Publisher = CType(UninstallKey.GetValue("Publisher"), String)
-                                zFolder = FindProgrammNameFolderPath(Publisher, ProgrammNames)
+                                zFolder = FindProgrammNameFolderPath(Publisher, ProgrammFolders)
                             End If
                         End If
                     End Using
@@ -94,19 +91,13 @@ Public Module modMain
     End Function
 
     Private Function GetFileExt(ByVal File As String) As String
-        Dim FileExt As String
-        FileExt = System.IO.Path.GetExtension(File).ToLower
-        Return FileExt
+        Return System.IO.Path.GetExtension(File).ToLower
     End Function
     Private Function DirectoryExists(ByVal Path As String) As Boolean
-        Dim zBoolean As Boolean
-        zBoolean = Directory.Exists(Path)
-        Return zBoolean
+        Return Directory.Exists(Path)
     End Function
     Private Function FileExists(ByVal Path As String) As Boolean
-        Dim zBoolean As Boolean
-        zBoolean = System.IO.File.Exists(Path)
-        Return zBoolean
+        Return System.IO.File.Exists(Path)
     End Function
 
     Private Function GetPath(ByVal SpecialFolder As Environment.SpecialFolder) As String
