@@ -2,7 +2,7 @@ Imports System.IO
 Imports QuickFind
 
 ''' <summary>
-''' Job 5: the list's context menu and keys. Explorer and the properties sheet are the stand-ins
+''' The list's context menu and keys. Explorer and the properties sheet are the stand-ins
 ''' from stubs/, which log the folder or file they were asked to show.
 ''' </summary>
 Public Class ContextMenuTests

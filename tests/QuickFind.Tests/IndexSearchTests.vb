@@ -2,7 +2,7 @@ Imports System.IO
 Imports QuickFind
 
 ''' <summary>
-''' Jobs 2 and 3: the index of the current view, its cache, and the search box.
+''' The index of the current view, its cache, and the search box.
 ''' </summary>
 Public Class IndexSearchTests
     Inherits ProgramTest

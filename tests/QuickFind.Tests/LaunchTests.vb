@@ -3,7 +3,7 @@ Imports System.Xml
 Imports QuickFind
 
 ''' <summary>
-''' Job 4: launching links, and the recent list every launch goes into.
+''' Launching links, and the recent list every launch goes into.
 ''' </summary>
 Public Class LaunchTests
     Inherits ProgramTest

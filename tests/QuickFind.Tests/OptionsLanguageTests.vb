@@ -4,7 +4,7 @@ Imports Microsoft.Win32
 Imports QuickFind
 
 ''' <summary>
-''' Jobs 9 and 10: the options dialog and the language of every caption and message.
+''' The options dialog and the language of every caption and message.
 ''' </summary>
 Public Class OptionsLanguageTests
     Inherits ProgramTest

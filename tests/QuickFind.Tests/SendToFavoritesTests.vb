@@ -3,7 +3,7 @@ Imports Microsoft.Win32
 Imports QuickFind
 
 ''' <summary>
-''' Jobs 6 and 8: the Send To submenu and the QuickFind favorites menu.
+''' The Send To submenu and the QuickFind favorites menu.
 ''' </summary>
 Public Class SendToFavoritesTests
     Inherits ProgramTest

@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Threading
 
 ''' <summary>
-''' Jobs 1 and 16: QuickFind.exe started as its user starts it, in a process of its own (it ends
+''' QuickFind.exe started as its user starts it, in a process of its own (it ends
 ''' with End), driven through its window with xdotool.
 ''' </summary>
 Public Class StartExitTests

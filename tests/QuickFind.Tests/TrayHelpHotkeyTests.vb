@@ -2,7 +2,7 @@ Imports System.IO
 Imports QuickFind
 
 ''' <summary>
-''' Jobs 11 to 15: the tray icon and its menu, Help, the global hotkey, the live update of the list
+''' The tray icon and its menu, Help, the global hotkey, the live update of the list
 ''' and the tooltips.
 ''' </summary>
 Public Class TrayHelpHotkeyTests

@@ -3,7 +3,7 @@ Imports System.Threading
 Imports QuickFind
 
 ''' <summary>
-''' Job 7: views, sorting, selecting and the dead-link search.
+''' Views, sorting, selecting and the dead-link search.
 ''' </summary>
 Public Class ViewsTests
     Inherits ProgramTest
