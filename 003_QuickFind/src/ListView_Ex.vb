@@ -45,7 +45,7 @@ Public Class ListViewItemEx
 
     Private Sort_ARRAY_Val As ArrayList
     Private ColorIndexVal As Integer
-    Private ExtensionVal As Object
+    Private ExtensionVal As String
     Private LocVal As Module1.Search_In
 
     ''' <summary>

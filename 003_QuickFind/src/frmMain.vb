@@ -952,19 +952,19 @@ Partial Public Class frmMain
                 Me.Visible = True : ShowInTaskbar = True
                 Dim borderheight, borderwidth As Integer
 
-                Dim certminsize As New Size(200, 0)
+                Dim NewMinimumSize As New Size(200, 0)
                 ' A minimum size applies only once the client area is at or below 205×147. For
                 ' example, borders of 16 and 39 give an outer minimum of 221×186. Larger sizes
                 ' clear the minimum.
                 If navw <= 205 Or navh <= 147 Then
                     borderwidth = Me.Width - navw
                     borderheight = Me.Height - navh
-                    certminsize = New Size(205 + borderwidth, 147 + borderheight)
+                    NewMinimumSize = New Size(205 + borderwidth, 147 + borderheight)
                 Else
-                    certminsize = Nothing
+                    NewMinimumSize = Nothing
                 End If
 
-                Me.MinimumSize = certminsize
+                Me.MinimumSize = NewMinimumSize
             End If
 
             ResizeProc()
@@ -2714,17 +2714,17 @@ Partial Public Class frmMain
     ''' and 1 needs 10 ticks (≈ 1.03, which Form.Opacity caps at 1).
     ''' </summary>
     Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
-        Dim Opa As Double
+        Dim TargetOpacity As Double
         If FadeIn = True Then
             FadeAngle = FadeAngle + (Math.PI / 90)
             FadeOpacity = Math.Sin(FadeAngle) * 3
             If AllowOpacity = True Then
-                Opa = CDbl(GetXMLVal("Settings", "Opacity", CStr(0.5)))
+                TargetOpacity = CDbl(GetXMLVal("Settings", "Opacity", CStr(0.5)))
             Else
-                Opa = 1
+                TargetOpacity = 1
             End If
             Me.Opacity = FadeOpacity
-            If FadeOpacity >= Opa Then Timer1.Stop()
+            If FadeOpacity >= TargetOpacity Then Timer1.Stop()
         End If
     End Sub
     ''' <summary>
